@@ -1,0 +1,60 @@
+Partial Class MainPanel
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents chkKillShadow As System.Windows.Forms.CheckBox
+    Friend WithEvents lblFolder_Library As System.Windows.Forms.Label
+    Friend WithEvents btnSelect_Library As System.Windows.Forms.Button
+    Friend WithEvents btnMakeArray As System.Windows.Forms.Button
+    Friend WithEvents btnMakeLibrary As System.Windows.Forms.Button
+    Friend WithEvents tbBaseModel As System.Windows.Forms.TextBox
+    Friend WithEvents lblBaseModel As System.Windows.Forms.Label
+    Friend WithEvents btnElement_New As System.Windows.Forms.Button
+    Friend WithEvents cbElement As System.Windows.Forms.ComboBox
+    Friend WithEvents tbGuid As System.Windows.Forms.TextBox
+    Friend WithEvents gbGuid As System.Windows.Forms.GroupBox
+    Friend WithEvents rbGuid_FS9 As System.Windows.Forms.RadioButton
+    Friend WithEvents rbGuid_Std As System.Windows.Forms.RadioButton
+    Friend WithEvents lblGuid As System.Windows.Forms.Label
+    Friend WithEvents lblGuidFormat As System.Windows.Forms.Label
+    Friend WithEvents chkLightOnly As System.Windows.Forms.CheckBox
+    Friend WithEvents btnElement_Edit As System.Windows.Forms.Button
+    Friend WithEvents btnNewGuid As System.Windows.Forms.Button
+    Friend WithEvents lblType_Light As System.Windows.Forms.Label
+    Friend WithEvents cbColor_Front As System.Windows.Forms.ComboBox
+    Friend WithEvents cbColor_Back As System.Windows.Forms.ComboBox
+    Friend WithEvents lblColor_Front As System.Windows.Forms.Label
+    Friend WithEvents lblColor_Back As System.Windows.Forms.Label
+    Friend WithEvents gbColor As System.Windows.Forms.GroupBox
+    Friend WithEvents lblVisLimits As System.Windows.Forms.Label
+    Friend WithEvents lblSpread_H As System.Windows.Forms.Label
+    Friend WithEvents tbSpread_H As System.Windows.Forms.TextBox
+    Friend WithEvents tbSpread_V As System.Windows.Forms.TextBox
+    Friend WithEvents lblSpread_V As System.Windows.Forms.Label
+    Friend WithEvents gbVisLimits As System.Windows.Forms.GroupBox
+    Friend WithEvents lblColor As System.Windows.Forms.Label
+    Friend WithEvents btnGo As System.Windows.Forms.Button
+    Friend WithEvents cbType_Light As System.Windows.Forms.ComboBox
+    Friend WithEvents lblSlope As System.Windows.Forms.Label
+    Friend WithEvents lblHeading As System.Windows.Forms.Label
+    Friend WithEvents tbHeading As System.Windows.Forms.TextBox
+    Friend WithEvents tbSlope As System.Windows.Forms.TextBox
+    Friend WithEvents gbOrientation As System.Windows.Forms.GroupBox
+    Friend WithEvents lblOrientation As System.Windows.Forms.Label
+    Friend WithEvents lblSequence As System.Windows.Forms.Label
+    Friend WithEvents cbSequence As System.Windows.Forms.ComboBox
+    Friend WithEvents rbStrobes_8 As System.Windows.Forms.RadioButton
+    Friend WithEvents rbStrobes_16 As System.Windows.Forms.RadioButton
+    Friend WithEvents gbStrobe As System.Windows.Forms.GroupBox
+    Friend WithEvents lblSeq_Of As System.Windows.Forms.Label
+    Friend WithEvents lblQtyBulbs As System.Windows.Forms.Label
+    Friend WithEvents tbQtyBulbs As System.Windows.Forms.TextBox
+    Friend WithEvents lblElement As System.Windows.Forms.Label
+    Friend WithEvents btnSelect_BaseModel As System.Windows.Forms.Button
+    Friend WithEvents chkStrobe_LimitVis As System.Windows.Forms.CheckBox
+    Friend WithEvents lblStrobe As System.Windows.Forms.Label
+    Friend WithEvents cbSeed_Strobe As System.Windows.Forms.ComboBox
+    Friend WithEvents lblSeed_Strobe As System.Windows.Forms.Label
+    Friend WithEvents lblBeacon As System.Windows.Forms.Label
+    Friend WithEvents gbBeacon As System.Windows.Forms.GroupBox
+
+End Class

@@ -1,0 +1,53 @@
+Partial Class MainPanel
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents lblBeacon_Period As System.Windows.Forms.Label
+    Friend WithEvents tbBeacon_On_Sec As System.Windows.Forms.TextBox
+    Friend WithEvents lblBeacon_On_Sec As System.Windows.Forms.Label
+    Friend WithEvents lblBeacon_Strobes As System.Windows.Forms.Label
+    Friend WithEvents tbBeacon_Period As System.Windows.Forms.TextBox
+    Friend WithEvents tbBeacon_Strobes As System.Windows.Forms.TextBox
+    Friend WithEvents rbStrobes_24 As System.Windows.Forms.RadioButton
+    Friend WithEvents cbPath_Library As System.Windows.Forms.ComboBox
+    Friend WithEvents gbLight As System.Windows.Forms.GroupBox
+    Friend WithEvents rbUse_BGL_LIGHT As System.Windows.Forms.RadioButton
+    Friend WithEvents rbUse_Effect As System.Windows.Forms.RadioButton
+    Friend WithEvents gbPCL As System.Windows.Forms.GroupBox
+    Friend WithEvents tbPCL_AutoOff As System.Windows.Forms.TextBox
+    Friend WithEvents lblPCL_AutoOff As System.Windows.Forms.Label
+    Friend WithEvents cbPCL_Trigger As System.Windows.Forms.ComboBox
+    Friend WithEvents lblPCL_Trigger As System.Windows.Forms.Label
+    Friend WithEvents tbPCL_Value As System.Windows.Forms.TextBox
+    Friend WithEvents lblPCL_Value As System.Windows.Forms.Label
+    Friend WithEvents lblPCL As System.Windows.Forms.Label
+    Friend WithEvents gbOpHours As System.Windows.Forms.GroupBox
+    Friend WithEvents chkOpHours_24 As System.Windows.Forms.CheckBox
+    Friend WithEvents tbOpHours_UTCOffset As System.Windows.Forms.TextBox
+    Friend WithEvents lblOpHours_UTCOffset As System.Windows.Forms.Label
+    Friend WithEvents tbOpHours_To As System.Windows.Forms.TextBox
+    Friend WithEvents lblOpHours_To As System.Windows.Forms.Label
+    Friend WithEvents tbOpHours_From As System.Windows.Forms.TextBox
+    Friend WithEvents lblOpHours_From As System.Windows.Forms.Label
+    Friend WithEvents lblOpHours As System.Windows.Forms.Label
+    Friend WithEvents lblSimObjects_ID As System.Windows.Forms.Label
+    Friend WithEvents tbSimObjects_ID As System.Windows.Forms.TextBox
+    Friend WithEvents tbPath_SceneryFolder As System.Windows.Forms.TextBox
+    Friend WithEvents lblSceneryFolderName As System.Windows.Forms.Label
+    Friend WithEvents lblDivider_PCL As System.Windows.Forms.Label
+    Friend WithEvents cbSeed_Beacon As System.Windows.Forms.ComboBox
+    Friend WithEvents lblSeed_Beacon As System.Windows.Forms.Label
+    Friend WithEvents gbLOD As System.Windows.Forms.GroupBox
+    Friend WithEvents lblLOD_Size_Max As System.Windows.Forms.Label
+    Friend WithEvents tbLOD_Size_Max As System.Windows.Forms.TextBox
+    Friend WithEvents tbLOD_Size_Min As System.Windows.Forms.TextBox
+    Friend WithEvents lblLOD_Range As System.Windows.Forms.Label
+    Friend WithEvents lblLOD_Size_Min As System.Windows.Forms.Label
+    Friend WithEvents tbLOD_Range As System.Windows.Forms.TextBox
+    Friend WithEvents lblLOD As System.Windows.Forms.Label
+    Friend WithEvents lblDivider_LibraryFolder As System.Windows.Forms.Label
+    Friend WithEvents gbYBias As System.Windows.Forms.GroupBox
+    Friend WithEvents tbYBias_Wigwag As System.Windows.Forms.TextBox
+    Friend WithEvents lblYBias_Wigwag As System.Windows.Forms.Label
+    Friend WithEvents tbYBias_PAPI_VASI As System.Windows.Forms.TextBox
+    Friend WithEvents lblYBias_PAPI_VASI As System.Windows.Forms.Label
+End Class
