@@ -6,7 +6,7 @@ Imports System.Text.RegularExpressions
 Friend Module Utilities
 
 #Region "Shared declarations"
-    Friend ALT_BACK_COLOR As Color = Color.AntiqueWhite
+    Friend ALT_BACK_COLOR As System.Drawing.Color = System.Drawing.Color.AntiqueWhite
 #End Region
 
 #Region "Make unique list item function"

@@ -13,6 +13,31 @@ Partial Module Common
 
 #Region "BGL Opcode Functions"
     ''' <summary>
+    ''' Fills aOpCodes with the name and byte length of each FS9 BGL opcode. A negative length
+    ''' marks the variable-length ones that OpCodeSize works out; unknown opcodes keep length 0.
+    ''' </summary>
+    Friend Sub Initialize_OpCodes()
+        Dim aTable() As String = {"00 EOF 2", "02 NOOP 2", "05 SURFACE 2", "06 SPNT 8", "07 CPNT 8", "08 CLOSURE 2",
+            "0D JUMP 4", "0E DEFRES 8", "0F STRRES 4", "10 CNTRES 4", "14 SCOLOR 4", "17 BRIGHTNESS 4",
+            "1C IFIN2 16", "1E HAZE 4", "21 IFIN3 22", "22 RETURN 2", "23 CALL 4", "24 IFIN1 10",
+            "25 SEPARATION_PLANE 14", "2D BGL_LIGHT 44", "2E LOAD 4", "2F SCALE 32", "32 PERSPECTIVE 2",
+            "33 SETWRD 6", "34 SUPER_SCALE 10", "38 CONCAVE 2", "39 IFMSK 8", "3B VINSTANCE 6",
+            "46 POINT_VICALL 22", "50 GCOLOR 4", "51 LCOLOR 4", "52 SCOLOR24 6", "5F IFSIZEV 8",
+            "88 JUMP_32 6", "89 VAR_BASE_32 6", "8A CALL_32 6", "96 CRASH_START -1", "9E BGL_INTERPOLATE 14",
+            "9F LOCAL_BASE_32 6", "A0 ZBIAS 4", "AE TRANSFORM_END 2", "AF TRANSFORM_MATRIX 50",
+            "B3 IFIN_32 12", "B5 VERTEX_LIST -1", "B6 MATERIAL_LIST -1", "B7 TEXTURE_LIST -1",
+            "B8 SET_MATERIAL 6", "B9 DRAW_TRILIST -1", "BA DRAW_LINELIST -1", "BB DRAW_POINTLIST -1",
+            "BC BEGIN 6", "BD END 2", "BF CRASH_LIST -1", "C4 SET_MATRIX_INDIRECT 4", "C6 TAG 4"}
+        For i As Integer = 0 To aOpCodes.GetUpperBound(0)
+            aOpCodes(i) = New SOPCODE("OPCODE_" & i.ToString("X2"), 0)
+        Next
+        For Each sEntry As String In aTable
+            Dim aField() As String = sEntry.Split(" "c)
+            aOpCodes(Convert.ToInt32(aField(0), 16)) = New SOPCODE(aField(1), CShort(aField(2)))
+        Next
+    End Sub
+
+    ''' <summary>
     ''' Returns the byte length of the opcode at iOffset, or -1 when the opcode is outside the
     ''' table. Fixed lengths come straight from aOpCodes. A negative table size means the length is
     ''' computed from a count word in the data.

@@ -766,7 +766,7 @@ Module FSVersion
                             Dim data As Object
                             data = r.GetValue(sK)
                             If data IsNot Nothing Then
-                                GetRegItem = Files_Binary.GetStringFromBytes(Files_Binary.GetBytesFromString_ASCII(data.ToString), 0).Trim
+                                GetRegItem = Files_Binary.GetStringFromBytes(Files_Binary.GetBytesFromString_ASCII(data.ToString), 0, -1).Trim
                                 If GetRegItem IsNot Nothing Then
                                     If fStrip Then
                                         ' e.g. "D:\Sim\." becomes "D:\Sim".
@@ -1108,7 +1108,7 @@ Module FSVersion
                 sBuff = asContents(index).Trim      'Note value returned by GETSTRINGVALUE() is also TRIMMED
                 If sBuff.TrimStart.StartsWith("[Area.", StringComparison.OrdinalIgnoreCase) Then     'NB: may have no "\Scenery" at end
                     iStartArea = index
-                    iLastArea = Math.Max(iLastArea, MakeInt(sBuff.Substring(6)))        'from "Area00x]
+                    iLastArea = Math.Max(iLastArea, MakeInt(sBuff.Substring(6), ""))        'from "Area00x]
 
                 ElseIf sBuff.TrimStart.StartsWith("Local", StringComparison.OrdinalIgnoreCase) Then
                     Dim sPath As String = GetStringValue(sBuff)
@@ -1149,7 +1149,7 @@ Module FSVersion
                     End If
 
                 ElseIf bCreate AndAlso sBuff.TrimStart.StartsWith("Layer", StringComparison.OrdinalIgnoreCase) Then
-                    iMaxLayer = Math.Max(iMaxLayer, CInt(GetNumericValue(sBuff)))
+                    iMaxLayer = Math.Max(iMaxLayer, CInt(GetNumericValue(sBuff, False)))
                 End If
             Next
 
@@ -1193,7 +1193,7 @@ Module FSVersion
                 Next
                 ' Trims the array to the lines kept.
                 ReDim Preserve asContents(index2 - 1)
-                DeleteFile(sPath_Cfg)
+                DeleteFile(sPath_Cfg, False)
                 If WriteTextFile(sPath_Cfg, Join(asContents, ControlChars.CrLf)) Then Return 1 Else Return -1
             ElseIf sTitle IsNot Nothing Then         ' (3) Return the title if the input one was nothing
                 sTitle = sStoredTitle
@@ -1246,7 +1246,7 @@ Module FSVersion
                             ' giving 42.
                             iLastArea = Math.Max(iLastArea, CInt(Val(sBuff.Substring(6))))
                         ElseIf bCreate AndAlso sBuff.TrimStart.StartsWith("Layer") Then
-                            iMaxLayer = Math.Max(iMaxLayer, CInt(GetNumericValue(sBuff)))
+                            iMaxLayer = Math.Max(iMaxLayer, CInt(GetNumericValue(sBuff, False)))
                         End If
                     End If
                 Next

@@ -929,16 +929,16 @@ Module Files_Binary
 
         If sVersion.Equals("MDL8", StringComparison.OrdinalIgnoreCase) Or _
            sVersion.Equals("MDL9", StringComparison.OrdinalIgnoreCase) Then
-            nVersion = eFSVer.FS8             '= 0
+            nVersion = FSVER_FS9             '= 0
 
         ElseIf sVersion.Equals("MDLX", StringComparison.OrdinalIgnoreCase) Then
-            nVersion = eFSVer.FSX             ' = 1
+            nVersion = FSVER_FSX             ' = 1
 
         ElseIf sVersion.Equals("PV20", StringComparison.OrdinalIgnoreCase) Then
-            nVersion = eFSVer.P3D      '= 4
+            nVersion = FSVER_P3D      '= 4
 
         Else
-            nVersion = eFSVer.Unknown        '= -1
+            nVersion = FSVER_NONE        '= -1
 
         End If
 
@@ -1010,7 +1010,7 @@ Module Files_Binary
         'Returns ModelName only from the data of an MDL file
         Dim iOffset As Integer, sSection As String, sValue As String = ""
 
-        If GetMdlFSVer(data_mdl) = eFSVer.FS8 Then
+        If GetMdlFSVer(data_mdl) = FSVER_FS9 Then
             sSection = "ISFT"
 
         Else
@@ -1041,7 +1041,7 @@ Module Files_Binary
         nSectionID = FindSectionInRIFF(data_mdl, 0, "TEXT")
 
         If nSectionID > 0 Then
-            If fFSVer = eFSVer.FS8 Then
+            If fFSVer = FSVER_FS9 Then
 
                 item = nSectionID + 16
                 iEndSection = CInt(Math.Min(CLng(nSectionID) + System.BitConverter.ToInt32(data_mdl, nSectionID + 4) - 1, data_mdl.Length - 1))

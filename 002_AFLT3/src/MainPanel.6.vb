@@ -39,9 +39,9 @@ Partial Public Class MainPanel
             Model1.Spread_H = nSpread_H
             Model1.Spread_V = nSpread_V
         End If
-        Model1.Size_Min = nLOD_Range
-        Model1.Size_Max = nLOD_Size_Min
-        Model1.Range_NM = nLOD_Size_Max
+        Model1.Size_Min = nLOD_Size_Min
+        Model1.Size_Max = nLOD_Size_Max
+        Model1.Range_NM = nLOD_Range
         Model1.Guid_Call = sGuid_Call
         Model1.Guid_Attach = sGuid_Attach
 
@@ -50,14 +50,13 @@ Partial Public Class MainPanel
         ' keeps the "%", which later picks the message and names the INI file.
         If Model1.MdlName.StartsWith("%") Then Model1.MdlName = Model1.MdlName.Substring(1)
 
-        'Do we have a base model?
-        If MakeModels.FindBaseModel(Model1, "", False) = "" Then
-            'no, create it from the LIGHT prototype
+        'Make the model from its base model; "" means it was made
+        If MakeModels.MakeJustModel(Model1, "", False) = "" Then
             sFile = sPath_Lights_INI & "\" & Model1.ElementName & ".ini"
             sData = MakeModelIni(Model1)
             bOverwrite = False
-            ' bSaved stays False unless the write returns True, so no message appears when a base
-            ' model exists or the write fails.
+            ' bSaved stays False unless the write returns True, so no message appears when the
+            ' model could not be made or the write fails.
             If WriteTextFile(sFile, sData, bOverwrite) = True Then
                 bSaved = True
             End If
@@ -75,7 +74,7 @@ Partial Public Class MainPanel
             End If
 
             'put up the final msg
-            MessageBox_NonModal.MsgBox_NonModal("Light INI file saved.  " & sMsg, IconType_Constants.e_Info, 5000)
+            MessageBox_NonModal.MsgBox_NonModal("Light INI file saved.  " & sMsg, 0, 5000)
         End If
 
     End Sub

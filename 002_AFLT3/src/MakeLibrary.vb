@@ -834,7 +834,7 @@ Public Class MakeLibrary
                 ' It tests the shared fFSVer.
                 BGL_LIGHTs_Created = Not (fFSVer >= 4 AndAlso MakeSimObject(model_var))
 
-                sErrs = MakeModels.CreateModelAndLightLib(model_var, sMdlName, BGL_LIGHTs_Created)
+                sErrs = MakeModels.MakeJustModel(model_var, sMdlName, BGL_LIGHTs_Created)
 
                 If sErrs = "" Then
                     ' The path is relative to the library folder, where the XML files are written.

@@ -101,7 +101,7 @@ Module MakeModel_X
             GetOffsets_XYZ(byTRAN, n, nAttachPt_X, nAttachPt_Y, nAttachPt_Z)
             MakeLight_9.makeLightASM(model, listSectionsAtt, 1)
 
-            If (model.Type = ObjTypes.Animation) Or (model.Type = ObjTypes.Animation_Static) Or (model.Type = ObjTypes.Lighting) Then
+            If (model.Type = TYPE_FLAG_APPROACH) Or (model.Type = TYPE_FLAG_OMNI) Or (model.Type = TYPE_FLAG_SPLIT) Then
                 AdjustColor(model, byVERB)
             End If
 
@@ -284,7 +284,7 @@ Module MakeModel_X
                     CopyBytes(byTRAN, byTRAN, nTRAN * 64 + 8, nTRAN_Offset + 0, 64)
                     nChildren = nTRAN_Attachpt
                     '4/1/2014
-                    If (model.Type = ObjTypes.Animation_Beacon) Or (model.Type = ObjTypes.Animation_Strobe_White) Then nChildren = nTRAN_Attachpt \ 2
+                    If (model.Type = TYPE_FLAG_PAPI) Or (model.Type = TYPE_FLAG_VASI) Then nChildren = nTRAN_Attachpt \ 2
                     If ParseLightPosn(model, nChildren, fX, fY, fZ) = True Then
                         ' The translation sits at bytes 48, 52 and 56 of each 64-byte TRAN entry.
                         ' The light's X goes to the first, its negated Z to the second and its Y

@@ -78,7 +78,7 @@ Module MakeModels
                     byMdl = {} : byMdl_Adjusted = {} : byLight = {}
                     If Not model.BaseModel.Equals("Surface") Then   ''   allow surface (aflt files) to return to adsim base model
                         ' A P3D base falls back to the FSX folder when the P3D file reads nothing.
-                        If GetMdlFile(sPath_Temp & sFile_Base, byMdl) > 0 OrElse (model.Version_Mdl = 4 AndAlso GetMdlFile(sPath_BaseModels_FSX & sFile_Base, byMdl, True) > 0) Then
+                        If GetMdlFile(sPath_Temp & sFile_Base, byMdl, False) > 0 OrElse (model.Version_Mdl = 4 AndAlso GetMdlFile(sPath_BaseModels_FSX & sFile_Base, byMdl, True) > 0) Then
                             fFSVer_Base = GetMdlFSVer(byMdl)
                             ' And binds tighter than Or, so this is three cases: an FS9 model
                             ' needs an FS9 base (0), an FSX model a base of 0 or 1, and higher
@@ -170,7 +170,7 @@ Module MakeModels
             CopyBytes(BitConverter.GetBytes(p - 8), bySHAD, 0, 4, 4)
         Else
             ' A separate "_Shad" file takes precedence over shadows already in bySHAD.
-            If GetMdlFile(model.ElementName & "_Shad", byExten) > 0 Then    '' separate file
+            If GetMdlFile(model.ElementName & "_Shad", byExten, False) > 0 Then    '' separate file
                 p = FindSectionInRIFF(byExten, 0, sExten)
                 If p > 0 Then   ''   copy shadows over from separate file to front of extensions
                     q = SectionEnd(byExten, p)
@@ -482,7 +482,7 @@ Module MakeModels
                 End While
             ElseIf GetStringFromBytes(byATTA_REFL, 0, 4).Equals("REFL") Then
                 p = 8
-                While p < SectionEnd(byATTA_REFL)
+                While p < SectionEnd(byATTA_REFL, 0)
                     ' REFL records hold the scene as int32 at +8 and the name at +16.
                     If BitConverter.ToInt32(byATTA_REFL, p + 8 + 0) = nScen Or nScen < 0 Then
                         r = p + 8 + 8
@@ -497,7 +497,7 @@ Module MakeModels
 
         ' r stays -1 when nothing matched, which gives "".
         If r > 0 Then
-            Return GetStringFromBytes(byATTA_REFL, r)
+            Return GetStringFromBytes(byATTA_REFL, r, -1)
         Else
             Return ""
         End If

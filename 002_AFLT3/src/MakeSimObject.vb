@@ -79,7 +79,7 @@ Module MakeSimObject
         If (strOut = "") Then
             Select Case (model.Type)
                 Case (3) : nYBias = nYBias_Approach ' 8R, 31, 09, 26
-                Case (4, 5) : nYBias = nYBias_PAPI_VASI ' PAPI and VASI Lights
+                Case 4, 5 : nYBias = nYBias_PAPI_VASI ' PAPI and VASI Lights
                 Case (8) : nYBias = nYBias_Wigwag
                 Case Else : nYBias = 0
             End Select
@@ -287,44 +287,44 @@ Module MakeSimObject
 
         ' ------------------  MODEL ---------------------------
 
-        Files_Binary.CopySection(dataBaseModel, byMDLH, "MDLH")
-        Files_Binary.CopySection(dataBaseModel, bySMAP, "SMAP")
-        Files_Binary.CopySection(dataBaseModel, byPARA, "PARA")
-        Files_Binary.CopySection(dataBaseModel, byBBOX, "BBOX")
-        Files_Binary.CopySection(dataBaseModel, byRADI, "RADI")
-        Files_Binary.CopySection(dataBaseModel, byTEXT, "TEXT", "MDLD")
+        Files_Binary.CopySection(dataBaseModel, byMDLH, "MDLH", 0)
+        Files_Binary.CopySection(dataBaseModel, bySMAP, "SMAP", 0)
+        Files_Binary.CopySection(dataBaseModel, byPARA, "PARA", 0)
+        Files_Binary.CopySection(dataBaseModel, byBBOX, "BBOX", 0)
+        Files_Binary.CopySection(dataBaseModel, byRADI, "RADI", 0)
+        Files_Binary.CopySection(dataBaseModel, byTEXT, "TEXT", "MDLD", 0)
 
         ' MAT3 is used when no MATE section is found. INDE and IND3 work the same way below.
         If (Files_Binary.FindSectionInRIFF(dataBaseModel, 0, "MATE") > 0) Then '  has MATE
-            Files_Binary.CopySection(dataBaseModel, byMATE, "MATE", "MDLD")
+            Files_Binary.CopySection(dataBaseModel, byMATE, "MATE", "MDLD", 0)
         Else
-            Files_Binary.CopySection(dataBaseModel, byMATE, "MAT3", "MDLD")
+            Files_Binary.CopySection(dataBaseModel, byMATE, "MAT3", "MDLD", 0)
         End If
 
         If (Files_Binary.FindSectionInRIFF(dataBaseModel, 0, "INDE") > 0) Then '  has INDE
-            Files_Binary.CopySection(dataBaseModel, byINDE, "INDE", "MDLD")
+            Files_Binary.CopySection(dataBaseModel, byINDE, "INDE", "MDLD", 0)
         Else
-            Files_Binary.CopySection(dataBaseModel, byINDE, "IND3", "MDLD")
+            Files_Binary.CopySection(dataBaseModel, byINDE, "IND3", "MDLD", 0)
         End If
 
-        Files_Binary.CopySection(dataBaseModel, byVERB, "VERB", "MDLD")
-        Files_Binary.CopySection(dataBaseModel, byANIB, "ANIB", "MDLD")
-        Files_Binary.CopySection(dataBaseModel, byTRAN, "TRAN", "MDLD")
-        Files_Binary.CopySection(dataBaseModel, byVISL, "VISL", "MDLD")
+        Files_Binary.CopySection(dataBaseModel, byVERB, "VERB", "MDLD", 0)
+        Files_Binary.CopySection(dataBaseModel, byANIB, "ANIB", "MDLD", 0)
+        Files_Binary.CopySection(dataBaseModel, byTRAN, "TRAN", "MDLD", 0)
+        Files_Binary.CopySection(dataBaseModel, byVISL, "VISL", "MDLD", 0)
 
         ' ----------------  AMAP section -------------------------------
 
-        Files_Binary.CopySection(dataBaseModel, byAMAP, "AMAP", "MDLD")
-        Files_Binary.CopySection(dataBaseModel, bySCEN, "SCEN", "MDLD")
-        Files_Binary.CopySection(dataBaseModel, bySGAL, "SGAL", "MDLD")
-        Files_Binary.CopySection(dataBaseModel, bySGVL, "SGVL", "MDLD")
-        Files_Binary.CopySection(dataBaseModel, byLODT, "LODT", "MDLD")
-        Files_Binary.CopySection(dataBaseModel, bySGJC, "SGJC", "MDLD")
-        Files_Binary.CopySection(dataBaseModel, bySGBR, "SGBR", "MDLD")
-        Files_Binary.CopySection(dataBaseModel, byPLAL, "PLAL", "MDLD")
-        Files_Binary.CopySection(dataBaseModel, byREFL, "REFL", "MDLD")
-        Files_Binary.CopySection(dataBaseModel, byATTO, "ATTO", "MDLD")
-        Files_Binary.CopySection(dataBaseModel, bySHAM, "SHAM")
+        Files_Binary.CopySection(dataBaseModel, byAMAP, "AMAP", "MDLD", 0)
+        Files_Binary.CopySection(dataBaseModel, bySCEN, "SCEN", "MDLD", 0)
+        Files_Binary.CopySection(dataBaseModel, bySGAL, "SGAL", "MDLD", 0)
+        Files_Binary.CopySection(dataBaseModel, bySGVL, "SGVL", "MDLD", 0)
+        Files_Binary.CopySection(dataBaseModel, byLODT, "LODT", "MDLD", 0)
+        Files_Binary.CopySection(dataBaseModel, bySGJC, "SGJC", "MDLD", 0)
+        Files_Binary.CopySection(dataBaseModel, bySGBR, "SGBR", "MDLD", 0)
+        Files_Binary.CopySection(dataBaseModel, byPLAL, "PLAL", "MDLD", 0)
+        Files_Binary.CopySection(dataBaseModel, byREFL, "REFL", "MDLD", 0)
+        Files_Binary.CopySection(dataBaseModel, byATTO, "ATTO", "MDLD", 0)
+        Files_Binary.CopySection(dataBaseModel, bySHAM, "SHAM", 0)
     End Sub
 
     Private Sub Make_BBOX(ByVal model As Model)

@@ -204,6 +204,14 @@ Public Class MsgBox_List
 
     End Sub
 
+    Private Sub Form_Closing(ByVal sender As Object, ByVal e As FormClosingEventArgs)
+        rectForm = New Rectangle(Location, Size)
+        listSelectedIndices.Clear()
+        For Each i As Integer In lbList.SelectedIndices
+            listSelectedIndices.Add(i)
+        Next
+    End Sub
+
     Private Sub ResizeDialog(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
         ConfigureDialog(True)
     End Sub
