@@ -402,6 +402,8 @@ Partial Module Common
             model.Type = TYPE_FLAG_WIGWAG
         ElseIf oLight.Style.Equals(TYPE_STRING_BEACON, StringComparison.OrdinalIgnoreCase) Then
             model.Type = TYPE_FLAG_BEACON
+        ElseIf oLight.Style.Equals(TYPE_STRING_BEACON_S, StringComparison.OrdinalIgnoreCase) Then
+            model.Type = TYPE_FLAG_BEACON_S
         End If
 
         If model.Size_Min = 0.0F Then Single.TryParse(oLight.Size_Min, model.Size_Min)

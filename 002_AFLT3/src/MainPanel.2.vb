@@ -6,7 +6,7 @@ Imports AFLT3.FSVersion
 Partial Public Class MainPanel
     Inherits System.Windows.Forms.Form
 
-    Private Sub Form_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Form_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         Dim ColorList As New List(Of String)
         Dim TypeList As New List(Of String)
@@ -267,7 +267,7 @@ Partial Public Class MainPanel
             Call Download.CheckForUpdate(Common.bNoCheckForUpdate, True, False, True, False)
         End If
     End Sub
-    Private Sub Form_Resize(sender As Object, e As System.EventArgs)
+    Private Sub Form_Resize(sender As Object, e As System.EventArgs) Handles MyBase.Resize
 
         ' Layout is skipped while the form is minimized. Form_Activated reuses this handler to lay
         ' out again.
@@ -277,12 +277,12 @@ Partial Public Class MainPanel
 
     End Sub
 
-    Private Sub Form_Activated(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Form_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
 
         Form_Resize(Nothing, Nothing)
 
     End Sub
-    Private Sub Form_Closing(ByVal sender As System.Object, ByVal e As FormClosingEventArgs)
+    Private Sub Form_Closing(ByVal sender As System.Object, ByVal e As FormClosingEventArgs) Handles MyBase.FormClosing
 
         Application.DoEvents()
         Call MakeLibrary.CloseDialog()

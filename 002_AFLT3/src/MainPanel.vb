@@ -103,7 +103,7 @@ Partial Public Class MainPanel
     ''' directly. Because this field is not declared WithEvents, a Handles clause cannot bind to it,
     ''' and any Tick handler has to be attached with AddHandler.
     ''' </summary>
-    Private tmrStartUp As Windows.Forms.Timer
+    Private tmrStartUp As New Windows.Forms.Timer
     ''' <summary>
     ''' Size is a structure, so this field holds its own copy. Later changes to the form's size do
     ''' not show up here until it is assigned again.
