@@ -1,0 +1,92 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Runs a test body in its own process (this assembly started by Mono) whose program folder is a
+''' fresh copy of this output folder, so the program reads and writes its files beside its exe as it
+''' does when started, and its shared state starts anew. Message boxes are answered and recorded.
+''' </summary>
+Public Module ProgramFolder
+
+    ''' <summary>Texts of the message boxes shown so far in this process.</summary>
+    Public Messages As New List(Of String)
+    ''' <summary>Answers given to the next message boxes, in order; OK (or Yes) when empty.</summary>
+    Public Answers As New Queue(Of DialogResult)
+    Private WithEvents tmrDialogs As Timer
+
+    Public Function Main(ByVal args() As String) As Integer
+        Try
+            tmrDialogs = New Timer With {.Interval = 50}
+            tmrDialogs.Start()
+            GetType(ProgramFolder).Assembly.GetType(args(0)).GetMethod(args(1)).Invoke(Nothing, Nothing)
+            Return 0
+        Catch ex As Exception
+            Console.WriteLine(If(ex.InnerException, ex).ToString)
+            Return 1
+        End Try
+    End Function
+
+    Private Sub AnswerDialogs() Handles tmrDialogs.Tick
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList
+            If f.GetType.Name = "MessageBoxForm" Then
+                Dim sText As String = CStr(f.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f))
+                Messages.Add(sText)
+                Dim answer As DialogResult = If(Answers.Count > 0, Answers.Dequeue, DialogResult.OK)
+                If answer = DialogResult.OK AndAlso Not CStr(f.GetType.GetField("msgbox_buttons", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f).ToString).Contains("OK") Then answer = DialogResult.Yes
+                f.DialogResult = answer
+            End If
+        Next
+    End Sub
+
+    ''' <summary>Lets the program run until bDone is true; fails after nSeconds.</summary>
+    Public Sub RunUntil(ByVal bDone As Func(Of Boolean), Optional ByVal nSeconds As Integer = 30)
+        Dim tEnd As Date = Now.AddSeconds(nSeconds)
+        Do Until bDone()
+            If Now > tEnd Then Throw New TimeoutException("The program did not get there; messages: " & String.Join(" | ", Messages))
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Loop
+    End Sub
+
+    ''' <summary>The repository's stubs folder.</summary>
+    Public Function StubsFolder() As String
+        If Environment.GetEnvironmentVariable("AFLT_STUBS") <> "" Then Return Environment.GetEnvironmentVariable("AFLT_STUBS")
+        Dim d As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
+        Do Until Directory.Exists(Path.Combine(d.FullName, "stubs"))
+            d = d.Parent
+        Loop
+        Return Path.Combine(d.FullName, "stubs")
+    End Function
+
+    ''' <summary>Lays out the stand-in simulators under the temp folder and returns their root.</summary>
+    Public Function StandInSimulators() As String
+        Dim sRoot As String = Path.Combine(Path.GetTempPath(), "aflt-sim")
+        Dim p As Process = Process.Start(New ProcessStartInfo("sh", """" & Path.Combine(StubsFolder(), "simulator", "setup.sh") & """ """ & sRoot & """ """ & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "FS9 Compilers") & """") With {.UseShellExecute = False})
+        p.WaitForExit()
+        Return sRoot
+    End Function
+
+    ''' <summary>Runs the Public Shared Sub sMethod of tClass in a program folder of its own.</summary>
+    Public Sub RunInProgram(ByVal tClass As Type, ByVal sMethod As String)
+        Dim sFrom As String = AppDomain.CurrentDomain.BaseDirectory
+        Dim sFolder As String = Path.Combine(Path.GetTempPath(), "aflt-" & Guid.NewGuid.ToString("N"))
+        For Each sFile As String In Directory.GetFiles(sFrom, "*", SearchOption.AllDirectories)
+            Dim sTo As String = Path.Combine(sFolder, sFile.Substring(sFrom.Length).TrimStart("/"c))
+            Directory.CreateDirectory(Path.GetDirectoryName(sTo))
+            File.Copy(sFile, sTo)
+        Next
+        Dim info As New ProcessStartInfo("mono", """" & Path.Combine(sFolder, "AFLT3.Tests.exe") & """ " & tClass.FullName & " " & sMethod) With {
+            .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True, .WorkingDirectory = sFolder}
+        info.EnvironmentVariables("MONO_IOMAP") = "all"
+        info.EnvironmentVariables("AFLT_STUBS") = StubsFolder()
+        Dim p As Process = Process.Start(info)
+        Dim sErr As Threading.Tasks.Task(Of String) = p.StandardError.ReadToEndAsync()
+        Dim sOut As String = p.StandardOutput.ReadToEnd()
+        p.WaitForExit()
+        If p.ExitCode <> 0 Then Throw New Xunit.Sdk.XunitException(sOut & sErr.Result)
+        Directory.Delete(sFolder, True)
+    End Sub
+
+End Module
