@@ -82,7 +82,7 @@ Module Download
 
             If nReturn = -1 AndAlso (bNoUpdateOnStartup_Chk And Not bNoUpdateOnStartup_Var) AndAlso _
                MsgBox("Do you wish to continue checking for updates at start-up?", MsgBoxStyle.YesNo) = MsgBoxResult.No Then
-                bNoUpdateOnStartup_Var = True
+                Common.bNoCheckForUpdate = True
             End If
 
             If nReturn = 0 Then

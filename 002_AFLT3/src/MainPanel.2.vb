@@ -264,7 +264,7 @@ Partial Public Class MainPanel
         End If
 
         If Not Common.bNoCheckForUpdate Then
-            Call Download.CheckForUpdate(Common.bNoCheckForUpdate, True, False, True, False)
+            Call Download.CheckForUpdate(True, Common.bNoCheckForUpdate, False, True, False)
         End If
     End Sub
     Private Sub Form_Resize(sender As Object, e As System.EventArgs) Handles MyBase.Resize

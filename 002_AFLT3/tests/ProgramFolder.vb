@@ -18,6 +18,7 @@ Public Module ProgramFolder
 
     Public Function Main(ByVal args() As String) As Integer
         Try
+            Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
             tmrDialogs = New Timer With {.Interval = 50}
             tmrDialogs.Start()
             GetType(ProgramFolder).Assembly.GetType(args(0)).GetMethod(args(1)).Invoke(Nothing, Nothing)
