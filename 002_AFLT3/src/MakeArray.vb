@@ -104,7 +104,7 @@ Public Class MakeArray
     Dim sPath As String
 
     FSControls_FillTB(listChks)
-    cbComplexity.Text = sArrayComplexity
+    If sArrayComplexity <> "" Then cbComplexity.Text = sArrayComplexity
 
     'Populate the path_xml combobox only if there has been a Library Folder change  _
     If Not sPath_LibraryFolder.Equals(sPath_LibraryFolder_Last) Then

@@ -16,7 +16,7 @@ Public Class StartTests
 
         Assert.Equal("Airfield Lights Toolkit - Version 3.1.02(f)", f.Text)
         Assert.Equal(10, f.cbType_Light.Items.Count)
-        Assert.Contains("Beacon Strobe", f.cbType_Light.Items.Cast(Of String))
+        Assert.Contains("Beacon_S", f.cbType_Light.Items.Cast(Of String))
         Assert.Contains("Amber", f.cbColor_Front.Items.Cast(Of String))
         Assert.DoesNotContain("PAPI-RED", f.cbColor_Front.Items.Cast(Of String))
         Assert.True(Common.listColor.Exists(Function(c) c.Name = "PAPI-RED"))
@@ -25,9 +25,9 @@ Public Class StartTests
         Assert.Empty(Messages)
 
         ' A scenery folder name gives each simulator its slot under Addon Scenery.
-        Directory.CreateDirectory(sSim & "/FSX/Addon Scenery/Field/scenery")
-        f.tbPath_SceneryFolder.Text = "Field"
-        Assert.Equal(sSim & "/FSX\Addon Scenery\Field\scenery", Common.sPath_Scenery_Save(FSVersion.FSVER_FSX))
+        Directory.CreateDirectory(sSim & "/FSX/Addon Scenery/StartField/scenery")
+        f.tbPath_SceneryFolder.Text = "StartField"
+        Assert.Equal(sSim & "/FSX\Addon Scenery\StartField\scenery", Common.sPath_Scenery_Save(FSVersion.FSVER_FSX))
         Assert.Equal("", Common.sPath_Scenery_Save(FSVersion.FSVER_FS9))
 
         f.Close()
