@@ -83,6 +83,8 @@ Partial Public Class MainPanel
         Common.sPath_BaseModels_FS9 = Common.sPath_BaseModels & "\FS9"
         Files_General_IO.CreateFolder(Common.sPath_BaseModels_FS9, False)
         Common.sPath_BaseModels_FSX = Common.sPath_BaseModels & "\FSX"
+        Common.sPath_Bases_FS9 = Common.sPath_BaseModels_FS9
+        Common.sPath_Bases_FSX = Common.sPath_BaseModels_FSX
         Files_General_IO.CreateFolder(Common.sPath_BaseModels_FSX, False)
         Common.sPath_BaseModels_P3D = Common.sPath_BaseModels & "\P3D"
         Files_General_IO.CreateFolder(Common.sPath_BaseModels_P3D, False)

@@ -14,6 +14,8 @@ Public Module ProgramFolder
     Public Messages As New List(Of String)
     ''' <summary>Answers given to the next message boxes, in order; OK (or Yes) when empty.</summary>
     Public Answers As New Queue(Of DialogResult)
+    ''' <summary>Texts typed into the next input boxes, in order; an empty queue cancels them.</summary>
+    Public Inputs As New Queue(Of String)
     Private WithEvents tmrDialogs As Timer
 
     Public Function Main(ByVal args() As String) As Integer
@@ -37,6 +39,10 @@ Public Module ProgramFolder
                 Dim answer As DialogResult = If(Answers.Count > 0, Answers.Dequeue, DialogResult.OK)
                 If answer = DialogResult.OK AndAlso Not CStr(f.GetType.GetField("msgbox_buttons", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f).ToString).Contains("OK") Then answer = DialogResult.Yes
                 f.DialogResult = answer
+            ElseIf f.GetType Is GetType(Form) AndAlso f.Modal AndAlso f.Controls.OfType(Of TextBox).Count = 1 Then
+                ' Interaction.InputBox
+                f.Controls.OfType(Of TextBox).Single.Text = If(Inputs.Count > 0, Inputs.Dequeue, "")
+                f.DialogResult = If(f.Controls.OfType(Of TextBox).Single.Text <> "", DialogResult.OK, DialogResult.Cancel)
             End If
         Next
     End Sub
@@ -49,6 +55,12 @@ Public Module ProgramFolder
             Application.DoEvents()
             Threading.Thread.Sleep(20)
         Loop
+    End Sub
+
+    ''' <summary>Types sText into the box and leaves it, as a user does.</summary>
+    Public Sub TypeInto(ByVal tb As Control, ByVal sText As String)
+        tb.Text = sText
+        GetType(Control).GetMethod("OnLostFocus", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(tb, {EventArgs.Empty})
     End Sub
 
     ''' <summary>The repository's stubs folder.</summary>

@@ -1,0 +1,75 @@
+Imports System.Windows.Forms
+
+Public Class LibraryTests
+
+    ''' <summary>Makes a new element of the light type through the main window and saves it.</summary>
+    Friend Shared Sub MakeElement(ByVal f As MainPanel, ByVal sName As String, ByVal sType As String)
+        Inputs.Enqueue(sName)
+        f.btnElement_New.PerformClick()
+        f.cbType_Light.SelectedItem = sType
+        If f.cbColor_Front.Enabled AndAlso f.cbColor_Front.SelectedIndex < 0 Then f.cbColor_Front.SelectedItem = "Green"
+        If f.cbColor_Back.Enabled Then f.cbColor_Back.SelectedItem = "Red"
+        If f.tbHeading.Enabled Then TypeInto(f.tbHeading, "90")
+        If f.cbSequence.Enabled Then f.cbSequence.SelectedIndex = 2 : f.cbSeed_Strobe.SelectedIndex = 0
+        If f.cbSeed_Beacon.Enabled Then f.cbSeed_Beacon.SelectedIndex = 0
+        f.btnGo.PerformClick()
+    End Sub
+
+    <Fact>
+    Public Sub Library_Settings_And_Elements_Come_Back()
+        RunInProgram(GetType(LibraryTests), NameOf(Library_Body))
+    End Sub
+
+    Public Shared Sub Library_Body()
+        Dim f As MainPanel = MakeArrayTests.StartWithLibrary()
+        Assert.True(Directory.Exists("Lib/Lights") And Directory.Exists("Lib/INI") And Directory.Exists("Lib/Arrays"))
+        f.tbSimObjects_ID.Text = "KSEA"
+        f.cbPCL_Trigger.SelectedItem = "COMM Frequency"
+        TypeInto(f.tbPCL_Value, "122.8")
+        TypeInto(f.tbPCL_AutoOff, "15")
+        f.chkOpHours_24.Checked = False
+        TypeInto(f.tbOpHours_From, "0600")
+        TypeInto(f.tbOpHours_To, "2200")
+        TypeInto(f.tbOpHours_UTCOffset, "-8")
+        TypeInto(f.tbYBias_Approach, "25")
+
+        MakeElement(f, "Edge", "Omni")
+        TypeInto(f.tbLOD_Size_Min, "1") : TypeInto(f.tbLOD_Size_Max, "2") : TypeInto(f.tbLOD_Range, "3")
+        f.btnGo.PerformClick()
+        MakeElement(f, "Glide", "PAPI")
+        Assert.Empty(Messages)
+        For Each sFile As String In {"Lights/Edge.mdl", "Lights/Edge_Light.mdl", "INI/Edge.ini", "Lights/Glide.mdl", "INI/Glide.ini"}
+            Assert.True(File.Exists("Lib/" & sFile), sFile)
+        Next
+        RunUntil(Function() Application.OpenForms.OfType(Of MessageBox_NonModal).Any)
+        Assert.Equal("Light INI file saved.  ", Application.OpenForms.OfType(Of MessageBox_NonModal).Single.lblMsg.Text)
+        Assert.Contains("Type=PAPI", File.ReadAllText("Lib/INI/Glide.ini"))
+
+        Inputs.Enqueue("Taxi Edge")
+        f.cbElement.SelectedItem = "Edge"
+        f.btnElement_Edit.PerformClick()
+        Assert.True(File.Exists("Lib/INI/Taxi Edge.ini") And File.Exists("Lib/Lights/Taxi Edge.mdl"))
+        Assert.False(File.Exists("Lib/INI/Edge.ini"))
+        f.Close()
+        Assert.Contains("Lib", File.ReadAllText("AFLT.ini"))
+        Assert.Contains("COMM Frequency", File.ReadAllText("Lib/Library.ini"))
+
+        ' Started again, the library, its settings and the elements come back.
+        Dim f2 As New MainPanel
+        f2.Show()
+        RunUntil(Function() f2.cbElement.Items.Count = 2)
+        Assert.Equal(Path.GetFullPath("Lib"), f2.cbPath_Library.Text)
+        Assert.Equal("Field", f2.tbPath_SceneryFolder.Text)
+        Assert.Equal("KSEA", f2.tbSimObjects_ID.Text)
+        Assert.Equal("COMM Frequency", f2.cbPCL_Trigger.Text)
+        Assert.Equal("122.8", f2.tbPCL_Value.Text)
+        Assert.Equal("15", f2.tbPCL_AutoOff.Text)
+        Assert.False(f2.chkOpHours_24.Checked)
+        Assert.Equal("25", f2.tbYBias_Approach.Text)
+        f2.cbElement.SelectedItem = "Taxi Edge"
+        Assert.Equal("Omni", f2.cbType_Light.Text)
+        Assert.Equal({"1", "2", "3"}, {f2.tbLOD_Size_Min.Text, f2.tbLOD_Size_Max.Text, f2.tbLOD_Range.Text})
+        f2.Close()
+    End Sub
+
+End Class
