@@ -713,7 +713,7 @@ Friend Module Files_General_IO
             ' shell's own error dialog.
             If FileExists(sPath, False) Then
                 If bRecycle Then
-                    My.Computer.FileSystem.DeleteFile(sPath, Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin)
+                    Microsoft.VisualBasic.FileIO.FileSystem.DeleteFile(sPath, Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin)
                 Else
                     My.Computer.FileSystem.DeleteFile(sPath)
                 End If
@@ -731,11 +731,11 @@ Friend Module Files_General_IO
         Try
             If FileExists(sPath, False) Then
                 If bRecycle Then
-                    My.Computer.FileSystem.DeleteFile(sPath, Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin)
+                    Microsoft.VisualBasic.FileIO.FileSystem.DeleteFile(sPath, Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin)
                 Else
                     ' With all dialogs shown the user can cancel the delete. The library then
                     ' throws by default, which is caught and returns -1.
-                    My.Computer.FileSystem.DeleteFile(sPath, Microsoft.VisualBasic.FileIO.UIOption.AllDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.DeletePermanently)
+                    Microsoft.VisualBasic.FileIO.FileSystem.DeleteFile(sPath, Microsoft.VisualBasic.FileIO.UIOption.AllDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.DeletePermanently)
                 End If
                 Return 1
             Else
@@ -758,7 +758,7 @@ Friend Module Files_General_IO
             ' deleted.
             For Each sPath In My.Computer.FileSystem.GetFiles(sFolder, Microsoft.VisualBasic.FileIO.SearchOption.SearchTopLevelOnly, sMask)
                 If bRecycle Then
-                    My.Computer.FileSystem.DeleteFile(sPath, Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin)
+                    Microsoft.VisualBasic.FileIO.FileSystem.DeleteFile(sPath, Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin)
                 Else
                     My.Computer.FileSystem.DeleteFile(sPath)
                 End If
@@ -779,9 +779,9 @@ Friend Module Files_General_IO
                 ' folders themselves remain.
                 For Each sPath As String In My.Computer.FileSystem.GetFiles(sFolder, so)
                     If bRecycle Then
-                        My.Computer.FileSystem.DeleteFile(sPath, Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin)
+                        Microsoft.VisualBasic.FileIO.FileSystem.DeleteFile(sPath, Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin)
                     Else
-                        My.Computer.FileSystem.DeleteFile(sPath, Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.DeletePermanently)
+                        Microsoft.VisualBasic.FileIO.FileSystem.DeleteFile(sPath, Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.DeletePermanently)
                     End If
                     Application.DoEvents()
                 Next
@@ -932,7 +932,7 @@ Friend Module Files_General_IO
                     My.Computer.FileSystem.CopyFile(sPath, sBackupFile, True)
                     Return 1
                 ElseIf fBackupFiles < 0 Then
-                    My.Computer.FileSystem.DeleteFile(sPath, Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin)
+                    Microsoft.VisualBasic.FileIO.FileSystem.DeleteFile(sPath, Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin)
                     Return 1
                 End If
             End If
