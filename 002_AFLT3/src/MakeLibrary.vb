@@ -565,7 +565,7 @@ Public Class MakeLibrary
             End If
         End If
         If lbModels_FS9.Enabled Then
-            For Each i In lbModels_FS9.CheckedIndices
+            For Each i In lbModels_FS9.CheckedIndices.Cast(Of Integer).ToArray
                 If Not GetModels(Me.lbModels_FS9.Items(CInt(i)).ToString, _
                                  listXML_FS9, _
                                  listXML_FSX_Bases, _
@@ -588,7 +588,7 @@ Public Class MakeLibrary
             ' SaveSimObject copies into this folder, so it must exist before the loop.
             bErrs = fFSVer > 4 And Not CreateFolder(sPath_LibraryFolder & "\AFLT for P3D\SimObjects", True)
             If Not bErrs Then
-                For Each i In lbModels_FSX.CheckedIndices
+                For Each i In lbModels_FSX.CheckedIndices.Cast(Of Integer).ToArray
                     ' Model format: 4 for targets above 4, FS9 (0) when custom effects are forced,
                     ' otherwise FSX (1).
                     If fFSVer > 4 Then
