@@ -262,7 +262,7 @@ Module Control
         '*** determine distance to SimObject
         '*** diffs in degrees
         delta_lat = nEyepoint_Lat - simobject.Lat
-        delta_lon = nEyepoint_Lon - simobject.Lon
+        delta_lon = (nEyepoint_Lon - simobject.Lon) * nCos_Eyepoint_Lat
         delta_alt_f = nEyepoint_Alt_F - simobject.Alt_F
         '*** convert diffs to feet
         dist_m = Math.Sqrt(delta_lat * delta_lat + delta_lon * delta_lon) * 20890067.59995093

@@ -239,8 +239,8 @@ Module XML
                                                             simObj.Tan_GS1 = Math.Tan(simObj.GlideSlope - (1 / 4) * (Math.PI / 180))
                                                             simObj.Tan_GS2 = Math.Tan(simObj.GlideSlope + (1 / 4) * (Math.PI / 180))
                                                         Case "VASI", "VASI-2", "VASI-3"
-                                                            ' VASI uses only the upper boundary in Tan_GS2.
-                                                            simObj.Tan_GS2 = Math.Tan(simObj.GlideSlope + (1 / 4) * (Math.PI / 180))
+                                                            ' VASI uses only the upper boundary, in Tan_GS1.
+                                                            simObj.Tan_GS1 = Math.Tan(simObj.GlideSlope + (1 / 4) * (Math.PI / 180))
                                                     End Select
                                                 Next xmlAttribute
                                             End If
