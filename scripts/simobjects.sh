@@ -17,7 +17,7 @@ elif [ ! -f "$AFLT_SIM/simconnect-state.txt" ]; then
     LATLON=$(cat "$DIR"/XML/*.xml | tr -s ' \r\n' ' ' | sed -n 's/.*<Airport[^>]* lat="\([^"]*\)"[^>]* lon="\([^"]*\)".*/\1 \2/p' | head -1)
     set -- $LATLON
     printf 'PLANE LATITUDE=%s\nPLANE LONGITUDE=%s\nPLANE ALTITUDE=1000\nTIME OF DAY=3\nAMBIENT VISIBILITY=10000\nLOCAL TIME=43200\n' \
-        "$(echo "${1:-0} - 1/60" | bc -l)" "${2:-0}" > "$AFLT_SIM/simconnect-state.txt"
+        "$(awk "BEGIN{print ${1:-0} - 1/60}")" "${2:-0}" > "$AFLT_SIM/simconnect-state.txt"
 fi
 if [ -z "$DISPLAY" ]; then RUN="xvfb-run -a"; else RUN=""; fi
 cd "$DIR"
