@@ -687,9 +687,9 @@ Public Class MakeLibrary
         End If
         If Not bErrs AndAlso Not bAbort AndAlso fFSVer > 4 AndAlso sPath_Airport_XML <> "" AndAlso listXML_SO.Count > 0 Then 'P3D-only.  Save XML SimObjects and light model, texture, and effects
             sPath_SimObjectsP3D = sPath_LibraryFolder & "\" & "AFLT for P3D"
-            ' The name carries the airport file name and its last-write time. ':' is replaced
-            ' because Windows file names cannot contain it.
-            sPath_XML_SimObjects = sPath_SimObjectsP3D & "\" & sSimObjects_ID & " (" & Path.GetFileNameWithoutExtension(sPath_Airport_XML) & " (" & My.Computer.FileSystem.GetFileInfo(sPath_Airport_XML).LastWriteTime.ToString.Replace(":", "-") & ")).xml"
+            ' The name carries the airport file name and its last-write time. ':' and '/' are replaced
+            ' because file names cannot contain them.
+            sPath_XML_SimObjects = sPath_SimObjectsP3D & "\" & sSimObjects_ID & " (" & Path.GetFileNameWithoutExtension(sPath_Airport_XML) & " (" & My.Computer.FileSystem.GetFileInfo(sPath_Airport_XML).LastWriteTime.ToString.Replace(":", "-").Replace("/", "-") & ")).xml"
             sPath_Backup = sPath_SimObjectsP3D & "\SimObjects\Texture"
             sBaseFile = Application.StartupPath & "\Textures\Lights_Calnonex"
             If Not WriteTextFile_List(sPath_XML_SimObjects, listXML_SO, 0) OrElse _

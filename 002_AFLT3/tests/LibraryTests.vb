@@ -36,14 +36,14 @@ Public Class LibraryTests
         MakeElement(f, "Edge", "Omni")
         TypeInto(f.tbLOD_Size_Min, "1") : TypeInto(f.tbLOD_Size_Max, "2") : TypeInto(f.tbLOD_Range, "3")
         f.btnGo.PerformClick()
-        MakeElement(f, "Glide", "PAPI")
+        MakeElement(f, "Glide", "PAPI-Left")
         Assert.Empty(Messages)
         For Each sFile As String In {"Lights/Edge.mdl", "Lights/Edge_Light.mdl", "INI/Edge.ini", "Lights/Glide.mdl", "INI/Glide.ini"}
             Assert.True(File.Exists("Lib/" & sFile), sFile)
         Next
         RunUntil(Function() Application.OpenForms.OfType(Of MessageBox_NonModal).Any)
         Assert.Equal("Light INI file saved.  ", Application.OpenForms.OfType(Of MessageBox_NonModal).Single.lblMsg.Text)
-        Assert.Contains("Type=PAPI", File.ReadAllText("Lib/INI/Glide.ini"))
+        Assert.Contains("Type=PAPI-Left", File.ReadAllText("Lib/INI/Glide.ini"))
 
         Inputs.Enqueue("Taxi Edge")
         f.cbElement.SelectedItem = "Edge"

@@ -40,7 +40,7 @@ Public Class MakeArrayTests
     Public Shared Sub Array_Body()
         Dim f As MainPanel = StartWithLibrary()
         MakeArrayFrom(f, {"; two blocks", "<47.5|-122.25|100F|90", "Omni|0|10|0|Blue", "Split|5|0|0|Green/Red", "/>",
-                          "<S33 30.0|E151 15.0|10M|0|North", "PAPI|0|0|0|1/3.0", "/>"})
+                          "<S33 30.0|E151 15.0|10M|0|North", "PAPI-Left|0|0|0|1/3.0", "/>"})
         Assert.Empty(Messages)
         For Each sFS As String In {"FS9", "FSX", "P3Dv4"}
             Assert.True(File.Exists(Path.GetTempPath() & "aflt-sim/" & sFS & "/Addon Scenery/Field/scenery/Field.bgl"), sFS)

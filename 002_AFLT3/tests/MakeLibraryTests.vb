@@ -7,7 +7,7 @@ Public Class MakeLibraryTests
     Friend Shared Function OpenMakeLibrary(ByVal sTarget As String) As MakeLibrary
         Dim f As MainPanel = MakeArrayTests.StartWithLibrary()
         LibraryTests.MakeElement(f, "Edge", "Omni")
-        LibraryTests.MakeElement(f, "Glide", "PAPI")
+        LibraryTests.MakeElement(f, "Glide", "PAPI-Left")
         LibraryTests.MakeElement(f, "Flash", "Strobe")
         f.chkLightOnly.Checked = True
         f.btnGo.PerformClick()
