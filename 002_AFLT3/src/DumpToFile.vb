@@ -262,7 +262,7 @@ Public Class DumpToFile
                     Next
                 Else
                     bReturn = False
-                    End
+                    Return False
                 End If
             End If
 
@@ -364,7 +364,7 @@ Public Class DumpToFile
                 For i As Integer = iGroup To lv.Groups.Count - 1
                     If iStart = 0 Then
                         If yPos + nRowHeight_PrintPage * 3 + nX_PrintPage > e.PageBounds.Height - 25 Then
-                            End
+                            nPage_PrintPage += 1 : e.HasMorePages = True : Exit Sub
                         Else
                             e.Graphics.DrawString(lv.Groups(i).ToString, font_PrintPage_Item, _
                                               Brushes.Black, xPos, yPos)
@@ -494,9 +494,10 @@ Public Class DumpToFile
             nCount = (nCount - TextRenderer.MeasureText(sHeader, fontItem).Width) \ 2
             If nCount < 0 Then nCount = 0
 
-            'Pad with spaces as needed in front of this header line
+            'Pad with spaces as needed in front of this header line (measured up to a "|", so that the
+            'trailing spaces count where a renderer leaves them out, as PadToColumnWidth_Print does)
             sLine = ""
-            Do While TextRenderer.MeasureText(sLine & "    ", fontItem).Width < nCount
+            Do While TextRenderer.MeasureText(sLine & "    |", fontItem).Width < nCount
                 sLine &= "    "
             Loop
             If sHeader <> "" Then listDump.Add(vbCrLf & sLine & sHeader & vbCrLf)
@@ -545,7 +546,7 @@ Public Class DumpToFile
             'List data
             If list Is Nothing Then
                 bReturn = False
-                End
+                Return False
             End If
         End If
 
@@ -554,7 +555,7 @@ Public Class DumpToFile
             ' The file is placed in the Work folder beside the executable, and .txt is added when
             ' missing.
             sFileName_ = Application.StartupPath & "\Work\" & sFileName
-            If Not sFileName_.EndsWith(".txt", StringComparison.OrdinalIgnoreCase) Then sFileName_ += ".txt "
+            If Not sFileName_.EndsWith(".txt", StringComparison.OrdinalIgnoreCase) Then sFileName_ += ".txt"
             If lv IsNot Nothing Then
                 ' In list mode the caller's list is written as it is, so the title bar put into
                 ' listDump is not included.
@@ -600,9 +601,9 @@ Public Class DumpToFile
         '   This lines the columns vertically (not just the cells)
         '   Spaces will be adjusted to font size
         If sSeparator = " " Then
-            ' Spaces are added while one more still keeps the text narrower than nWidth, then two
-            ' fixed spaces follow.
-            Do While TextRenderer.MeasureText(sText & " ", font, New Size(0, 0), TextFormatFlags.ExpandTabs).Width < nWidth
+            ' Spaces are added while one more (measured up to a "|") still keeps the text narrower than
+            ' nWidth, then two fixed spaces follow.
+            Do While TextRenderer.MeasureText(sText & " |", font, New Size(0, 0), TextFormatFlags.ExpandTabs).Width < nWidth
                 sText += " "
             Loop
             Return sText & "  "

@@ -57,6 +57,19 @@ Public Module ProgramFolder
         Loop
     End Sub
 
+    ''' <summary>Runs act once on the first open form of type T, as soon as it shows.</summary>
+    Public Sub WhenShown(Of T As Form)(ByVal act As Action(Of T), Optional ByVal bDone As Func(Of T, Boolean) = Nothing)
+        Dim tmr As New Timer With {.Interval = 50}
+        AddHandler tmr.Tick, Sub()
+                                 Dim f As T = Application.OpenForms.OfType(Of T).FirstOrDefault
+                                 If f IsNot Nothing AndAlso f.Visible AndAlso (bDone Is Nothing OrElse bDone(f)) Then
+                                     tmr.Stop()
+                                     act(f)
+                                 End If
+                             End Sub
+        tmr.Start()
+    End Sub
+
     ''' <summary>Types sText into the box and leaves it, as a user does.</summary>
     Public Sub TypeInto(ByVal tb As Control, ByVal sText As String)
         tb.Text = sText

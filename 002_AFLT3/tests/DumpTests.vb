@@ -1,0 +1,54 @@
+Imports System.Windows.Forms
+
+Public Class DumpTests
+
+    <Fact>
+    Public Sub List_Is_Saved_In_Each_Separator_Style()
+        RunInProgram(GetType(DumpTests), NameOf(Save_Body))
+    End Sub
+
+    Public Shared Sub Save_Body()
+        Dim lv As New ListView
+        lv.Columns.Add("Light") : lv.Columns.Add("Colour")
+        lv.Items.Add(New ListViewItem({"Edge", "Blue"}))
+        lv.Items.Add(New ListViewItem({"Threshold", "Green"}))
+        For Each sStyle As String In {"Comma", "Tab", "Padded"}
+            WhenShown(Of DumpToFile)(Sub(d)
+                                         d.Controls.Find("rbSep_" & sStyle, True).OfType(Of RadioButton).Single.Checked = True
+                                         d.chkNotepad.Checked = False
+                                         d.btnSave.PerformClick()
+                                     End Sub)
+            Assert.True(New DumpToFile().Open(lv, "Lights_" & sStyle, "Light list", "", False, True))
+        Next
+        Dim sWork As String = Application.StartupPath & "/Work/"
+        Assert.Equal({"Light list", vbCrLf & "File: AIFP\Work\Lights_Comma" & vbCrLf, "Light,Colour,", "", "Edge,Blue,", "Threshold,Green,"}.SelectMany(Function(s) s.Split({vbCrLf}, StringSplitOptions.None)),
+                     File.ReadAllLines(sWork & "Lights_Comma.txt"))
+        Assert.Equal("Threshold" & vbTab & "Green" & vbTab, File.ReadAllLines(sWork & "Lights_Tab.txt").Last)
+        Dim asPadded() As String = File.ReadAllLines(sWork & "Lights_Padded.txt")
+        ' Padded with spaces to the widest entry of the first column (as wide as the font measures).
+        Assert.True(asPadded(asPadded.Length - 2).IndexOf("Blue") > "Threshold".Length And asPadded.Last.IndexOf("Green") > "Threshold".Length)
+        Assert.DoesNotContain(",", asPadded.Last)
+    End Sub
+
+    <Fact>
+    Public Sub Abort_Stops_Make_Library_With_The_Models_Made_So_Far()
+        RunInProgram(GetType(DumpTests), NameOf(Abort_Body))
+    End Sub
+
+    Public Shared Sub Abort_Body()
+        Dim ml As MakeLibrary = MakeLibraryTests.OpenMakeLibrary("FSX")
+        ' Abort as soon as the first model is in Lights (emptied of the elements' own models first).
+        For Each sFile As String In Directory.GetFiles("Lib/Lights")
+            File.Delete(sFile)
+        Next
+        File.Delete(Path.GetTempPath() & "aflt-sim/FSX/Addon Scenery/Field/scenery/AFLT_Lib_FSX_Bases.bgl")
+        WhenShown(Of ProgressBar)(Sub(pb) pb.Controls.Find("btnAbort", True).OfType(Of Button).First(Function(b) b.Visible).PerformClick(),
+                                   Function(pb) Directory.GetFiles("Lib/Lights", "*.mdl").Length > 0)
+        ml.btnGo.PerformClick()
+        Dim nMade As Integer = Directory.GetFiles("Lib/Lights", "*.mdl").Length
+        Assert.True(nMade > 0 And nMade < 6, nMade & " models")
+        Assert.False(File.Exists("Lib/AFLT_Lib_FSX_Bases.xml"))
+        Assert.False(File.Exists(Path.GetTempPath() & "aflt-sim/FSX/Addon Scenery/Field/scenery/AFLT_Lib_FSX_Bases.bgl"))
+    End Sub
+
+End Class
