@@ -3,10 +3,17 @@
 # (default $HOME/AFLT-sim), starts the update server stand-in (stubs/updateserver) on
 # 127.0.0.1 serving $AFLT_SIM/update-server (made with the running release if missing) and
 # starts the main program, its requests sent there through http_proxy, under Xvfb when there
-# is no display.
+# is no display. Printing goes to CUPS's PDF printer (Debian's cups-pdf), set up here.
 set -e
 cd "$(dirname "$0")/.."
 dotnet build AFLT.slnx -v q -nologo
+# The printer: CUPS with its PDF printer as the default; prints land in $HOME/PDF.
+if ! command -v cupsd >/dev/null; then
+    apt-get update && DEBIAN_FRONTEND=noninteractive apt-get install -y cups printer-driver-cups-pdf
+fi
+lpstat -r >/dev/null 2>&1 || { cupsd; sleep 2; }
+lpstat -p PDF >/dev/null 2>&1 || lpadmin -p PDF -v cups-pdf:/ -E -P /usr/share/ppd/cups-pdf/CUPS-PDF_opt.ppd
+lpoptions -d PDF >/dev/null
 SIM="${AFLT_SIM:-$HOME/AFLT-sim}"
 BIN="$PWD/002_AFLT3/src/bin/Debug"
 sh stubs/simulator/setup.sh "$SIM" "$BIN/FS9 Compilers"

@@ -192,8 +192,10 @@ Public Class DumpToFile
         font_PrintPage_Title = New Font("Arial", 10, FontStyle.Bold)
         bReturn = True
 
-        'Set column widths
-        Dim m As Graphics = PrinterSettings.CreateMeasurementGraphics
+        'Set column widths, measured as on the printed page: 1/100 inch (a page of 100 dpi)
+        Dim bmMeasure As New Bitmap(1, 1)
+        bmMeasure.SetResolution(100, 100)
+        Dim m As Graphics = Graphics.FromImage(bmMeasure)
         With m
 
             'Set the column widths
