@@ -413,7 +413,8 @@ Partial Public Class MainPanel
     End Sub
     Private Sub chkStrobe_LimitVis_CheckedChanged(sender As Object, e As EventArgs) _
     Handles chkStrobe_LimitVis.CheckedChanged
-        InitializeControls()
+        ' New clears the light type before this box, so there may be no type to set up.
+        If iLightType >= 0 Then InitializeControls()
 
     End Sub
 
