@@ -268,8 +268,9 @@ Public Class MakeLibrary
         lblFS9.Enabled = fFSVer < 4
         Me.lbModels_FS9.Enabled = Me.lblFS9.Enabled
         Me.btnCheckAll_FS9.Enabled = Me.lblFS9.Enabled
-        ' Checks in a disabled list are cleared so that they are not compiled.
-        If Not Me.lbModels_FS9.Enabled Then
+        ' Checks in a disabled list are cleared so that they are not compiled. The target decides,
+        ' not Enabled, which reads False while a modal box is open over the dialog.
+        If Not fFSVer < 4 Then
             For iModel As Integer = 0 To lbModels_FS9.Items.Count - 1
                 lbModels_FS9.SetItemChecked(iModel, False)
             Next
@@ -277,7 +278,7 @@ Public Class MakeLibrary
         lblFSX.Enabled = fFSVer >= 1
         lbModels_FSX.Enabled = lblFSX.Enabled
         btnCheckAll_FSX.Enabled = lblFSX.Enabled
-        If Not lbModels_FSX.Enabled Then
+        If Not fFSVer >= 1 Then
             For iModel As Integer = 0 To lbModels_FSX.Items.Count - 1
                 lbModels_FSX.SetItemChecked(iModel, False)
             Next
@@ -565,7 +566,7 @@ Public Class MakeLibrary
             End If
         End If
         If lbModels_FS9.Enabled Then
-            For Each i In lbModels_FS9.CheckedIndices.Cast(Of Integer).ToArray
+            For Each i In lbModels_FS9.CheckedIndices
                 If Not GetModels(Me.lbModels_FS9.Items(CInt(i)).ToString, _
                                  listXML_FS9, _
                                  listXML_FSX_Bases, _
@@ -588,7 +589,7 @@ Public Class MakeLibrary
             ' SaveSimObject copies into this folder, so it must exist before the loop.
             bErrs = fFSVer > 4 And Not CreateFolder(sPath_LibraryFolder & "\AFLT for P3D\SimObjects", True)
             If Not bErrs Then
-                For Each i In lbModels_FSX.CheckedIndices.Cast(Of Integer).ToArray
+                For Each i In lbModels_FSX.CheckedIndices
                     ' Model format: 4 for targets above 4, FS9 (0) when custom effects are forced,
                     ' otherwise FSX (1).
                     If fFSVer > 4 Then

@@ -36,7 +36,7 @@ Public Class DumpTests
     End Sub
 
     Public Shared Sub Abort_Body()
-        Dim ml As MakeLibrary = MakeLibraryTests.OpenMakeLibrary("FSX")
+        Dim ml As MakeLibrary = MakeLibraryTests.OpenMakeLibrary("FSX", "Approach", "VASI", "Beacon", "Split")
         ' Abort as soon as the first model is in Lights (emptied of the elements' own models first).
         For Each sFile As String In Directory.GetFiles("Lib/Lights")
             File.Delete(sFile)
@@ -46,7 +46,7 @@ Public Class DumpTests
                                    Function(pb) Directory.GetFiles("Lib/Lights", "*.mdl").Length > 0)
         ml.btnGo.PerformClick()
         Dim nMade As Integer = Directory.GetFiles("Lib/Lights", "*.mdl").Length
-        Assert.True(nMade > 0 And nMade < 6, nMade & " models")
+        Assert.True(nMade > 0 And nMade < 14, nMade & " models")
         Assert.False(File.Exists("Lib/AFLT_Lib_FSX_Bases.xml"))
         Assert.False(File.Exists(Path.GetTempPath() & "aflt-sim/FSX/Addon Scenery/Field/scenery/AFLT_Lib_FSX_Bases.bgl"))
     End Sub

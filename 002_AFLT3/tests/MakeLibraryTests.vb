@@ -4,8 +4,11 @@ Public Class MakeLibraryTests
 
     ''' <summary>A library with elements on FS9 and FSX bases and a light-only one, and the Make
     ''' Library dialog open for the target sTarget with all models of its list checked.</summary>
-    Friend Shared Function OpenMakeLibrary(ByVal sTarget As String) As MakeLibrary
+    Friend Shared Function OpenMakeLibrary(ByVal sTarget As String, ParamArray asMore() As String) As MakeLibrary
         Dim f As MainPanel = MakeArrayTests.StartWithLibrary()
+        For Each sType As String In asMore
+            LibraryTests.MakeElement(f, "More_" & sType, sType)
+        Next
         LibraryTests.MakeElement(f, "Edge", "Omni")
         LibraryTests.MakeElement(f, "Glide", "PAPI-Left")
         LibraryTests.MakeElement(f, "Flash", "Strobe")

@@ -107,11 +107,19 @@ Public Module ProgramFolder
             .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True, .WorkingDirectory = sFolder}
         info.EnvironmentVariables("MONO_IOMAP") = "all"
         info.EnvironmentVariables("AFLT_STUBS") = StubsFolder()
-        Dim p As Process = Process.Start(info)
-        Dim sErr As Threading.Tasks.Task(Of String) = p.StandardError.ReadToEndAsync()
-        Dim sOut As String = p.StandardOutput.ReadToEnd()
-        p.WaitForExit()
-        If p.ExitCode <> 0 Then Throw New Xunit.Sdk.XunitException(sOut & sErr.Result)
+        Dim p As Process
+        Dim sOut As String
+        Dim nTries As Integer = 0
+        Do
+            ' A process that finds no X display (Xvfb now and then refuses one) is started again.
+            p = Process.Start(info)
+            Dim sErr As Threading.Tasks.Task(Of String) = p.StandardError.ReadToEndAsync()
+            sOut = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            sOut &= sErr.Result
+            nTries += 1
+        Loop While p.ExitCode <> 0 AndAlso sOut.Contains("Could not open display") AndAlso nTries < 3
+        If p.ExitCode <> 0 Then Throw New Xunit.Sdk.XunitException(sOut)
         Directory.Delete(sFolder, True)
     End Sub
 
