@@ -1229,7 +1229,7 @@ Public Class MakeLibrary
                     Strobe_Duration_On = Strobe_Cycle \ Strobes
                     ' Example: sequence 3 and seed 5 give (2 + 4) Mod 24 = 6.
                     SeqNum = (Model.Strobe_Sequence - 1 + (Model.Start_Seed - 1)) Mod 24
-                ElseIf Model.Type = 9 Then
+                ElseIf Model.Type = 9 Or Model.Type = 10 Then
                     '<Flash Duration_Seq="2000" Flashes="2" Duration_Flash="500" SeqNum="2"/>
                     Strobe_Cycle = Model.Beacon_Period
                     Strobes = Model.Beacon_Strobes
@@ -1247,8 +1247,8 @@ Public Class MakeLibrary
                         Strobes = 0
                     End If
                 End If
-                ' Type 9 writes a Flash element even when it has zero strobes.
-                If Strobes > 0 Or Model.Type = 9 Then
+                ' Beacons (types 9 and 10) write a Flash element even with zero strobes.
+                If Strobes > 0 Or Model.Type = 9 Or Model.Type = 10 Then
                     xmlSimObjects = xmlSimObjects & _
                             "      <Flash Duration_Seq=""" & Strobe_Cycle.ToString & """ Flashes=""" & Strobes.ToString & """ Duration_Flash=""" & Strobe_Duration_On.ToString & """ SeqNum=""" & SeqNum.ToString & """/>" & vbCrLf
                 End If

@@ -55,6 +55,8 @@ Public Class MakeLibraryP3DTests
         Assert.Equal("47.5003", papi.SelectSingleNode("Placement/@Lat").Value)
         Assert.Equal("PAPI-Left", papi.SelectSingleNode("Model/PAPI_VASI/@Type").Value)
         Assert.Equal("30", papi.SelectSingleNode("Model/ConditionalVisibility/@Spread_H").Value)
+        ' Beacons with strobes flash as beacons do.
+        Assert.Equal("2", doc.SelectSingleNode("/AFLT/SimObject/Model[@Type='BEACON_S']/Flash/@Duration_Seq").Value)
     End Sub
 
     <Fact>
