@@ -195,12 +195,13 @@ Public Class MsgBox_List
             If btn2.Visible Then btn2.Width = CInt(gr.MeasureString(btn2.Text, btn2.Font).Width) + FontHeight * 2
             If btn3.Visible Then btn3.Width = CInt(gr.MeasureString(btn3.Text, btn3.Font).Width) + FontHeight * 2
         End Using
-        'Location & Size will only be valid if rectForm valid.
+        ConfigureDialog(False)
+        'Location & Size will only be valid if rectForm valid. Set after the layout, whose resize
+        'fits the list to the kept size.
         If Utilities.RectInView(rectForm) Then
             Location = rectForm.Location
             Size = rectForm.Size
         End If
-        ConfigureDialog(False)
 
     End Sub
 

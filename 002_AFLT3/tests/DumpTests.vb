@@ -31,6 +31,27 @@ Public Class DumpTests
     End Sub
 
     <Fact>
+    Public Sub Message_List_Keeps_Its_Size_And_Hands_Back_The_Selection()
+        RunInProgram(GetType(DumpTests), NameOf(Message_List_Body))
+    End Sub
+
+    Public Shared Sub Message_List_Body()
+        Dim listSelected As New List(Of Integer)
+        WhenShown(Of MsgBox_List)(Sub(l)
+                                      l.Size = New Drawing.Size(l.Width + 100, l.Height + 50)
+                                      l.lbList.SelectedIndex = 1
+                                      l.btn1.PerformClick()
+                                  End Sub)
+        Call New MsgBox_List().Open(New List(Of String) From {"temp.asm(3) : error : undefined symbol x", "second line"}, "", "Errors/Compiler Output", listSelected, False)
+        Assert.Equal({1}, listSelected)
+        Dim szKept As Drawing.Size = MsgBox_List.rectForm.Size
+        Call New MsgBox_List().MultiLineMsg("a" & vbCrLf & "b", "", "again")
+        RunUntil(Function() Application.OpenForms.OfType(Of MsgBox_List).Any)
+        Dim szShown As Drawing.Size = Application.OpenForms.OfType(Of MsgBox_List).Single.Size
+        Assert.Equal(szKept, szShown)
+    End Sub
+
+    <Fact>
     Public Sub Abort_Stops_Make_Library_With_The_Models_Made_So_Far()
         RunInProgram(GetType(DumpTests), NameOf(Abort_Body))
     End Sub
