@@ -3,6 +3,7 @@
 ' BGL code of <file>.mdl beside the source, in two passes so that labels may be used before they
 ' stand. A line it can't read gets an "error" line on standard output and no .mdl is written.
 ' The opcodes are the ones the main program's opcode table (Common.Initialize_OpCodes) knows.
+' A run can make it report an error: lines holding the text of $BGLC_9_ERROR are refused.
 Imports System.Globalization
 Imports System.Text.RegularExpressions
 
@@ -53,6 +54,7 @@ Module BGLC_9
     Private Sub AssembleLine(ByVal sLine As String)
         sLine = sLine.Split(";"c)(0).Trim
         If sLine = "" Then Return
+        If Environment.GetEnvironmentVariable("BGLC_9_ERROR") <> "" AndAlso sLine.Contains(Environment.GetEnvironmentVariable("BGLC_9_ERROR")) Then Throw New Exception("refused for this run")
         Dim m As Match = Regex.Match(sLine, "^(\w+)\s+label\b", RegexOptions.IgnoreCase)
         If m.Success Then
             dictLabels(m.Groups(1).Value) = code.Count
