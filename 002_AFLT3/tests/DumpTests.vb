@@ -62,14 +62,14 @@ Public Class DumpTests
         For Each sFile As String In Directory.GetFiles("Lib/Lights")
             File.Delete(sFile)
         Next
-        File.Delete(Path.GetTempPath() & "aflt-sim/FSX/Addon Scenery/Field/scenery/AFLT_Lib_FSX_Bases.bgl")
+        File.Delete(SimRoot & "/FSX/Addon Scenery/Field/scenery/AFLT_Lib_FSX_Bases.bgl")
         WhenShown(Of ProgressBar)(Sub(pb) pb.Controls.Find("btnAbort", True).OfType(Of Button).First(Function(b) b.Visible).PerformClick(),
                                    Function(pb) Directory.GetFiles("Lib/Lights", "*.mdl").Length > 0)
         ml.btnGo.PerformClick()
         Dim nMade As Integer = Directory.GetFiles("Lib/Lights", "*.mdl").Length
         Assert.True(nMade > 0 And nMade < 14, nMade & " models")
         Assert.False(File.Exists("Lib/AFLT_Lib_FSX_Bases.xml"))
-        Assert.False(File.Exists(Path.GetTempPath() & "aflt-sim/FSX/Addon Scenery/Field/scenery/AFLT_Lib_FSX_Bases.bgl"))
+        Assert.False(File.Exists(SimRoot & "/FSX/Addon Scenery/Field/scenery/AFLT_Lib_FSX_Bases.bgl"))
     End Sub
 
 End Class

@@ -5,15 +5,11 @@ Public Class MakeArrayTests
     ''' <summary>Starts the program with the stand-in simulators and opens a new library "Lib" whose
     ''' scenery folder "Field" exists under each simulator's Addon Scenery.</summary>
     Friend Shared Function StartWithLibrary() As MainPanel
-        Dim sSim As String = StandInSimulators()
+        Dim f As MainPanel = StartMainPanel()
         For Each sFS As String In {"FS9", "FSX", "P3Dv4"}
-            Directory.CreateDirectory(sSim & "/" & sFS & "/Addon Scenery/Field/scenery")
+            Directory.CreateDirectory(SimRoot & "/" & sFS & "/Addon Scenery/Field/scenery")
         Next
-        File.WriteAllText("AFLT.ini", "No Check For Update=True")
         Directory.CreateDirectory("Lib")
-        Dim f As New MainPanel
-        f.Show()
-        RunUntil(Function() FSVersion.sPathFS(FSVersion.FSVER_FS9) <> "")
         f.cbPath_Library.Text = Path.GetFullPath("Lib")
         f.tbPath_SceneryFolder.Text = "Field"
         Return f
@@ -43,7 +39,7 @@ Public Class MakeArrayTests
                           "<S33 30.0|E151 15.0|10M|0|North", "PAPI-Left|0|0|0|1/3.0", "/>"})
         Assert.Empty(Messages)
         For Each sFS As String In {"FS9", "FSX", "P3Dv4"}
-            Assert.True(File.Exists(Path.GetTempPath() & "aflt-sim/" & sFS & "/Addon Scenery/Field/scenery/Field.bgl"), sFS)
+            Assert.True(File.Exists(SimRoot & "/" & sFS & "/Addon Scenery/Field/scenery/Field.bgl"), sFS)
         Next
         Dim sXml As String = File.ReadAllText("Lib/Arrays/Field.xml")
         Assert.Equal(3, System.Text.RegularExpressions.Regex.Matches(sXml, "<SceneryObject").Count)
@@ -62,12 +58,12 @@ Public Class MakeArrayTests
     Public Shared Sub Bad_Latitude_Body()
         Dim f As MainPanel = StartWithLibrary()
         For Each sFS As String In {"FS9", "FSX", "P3Dv4"}
-            File.Delete(Path.GetTempPath() & "aflt-sim/" & sFS & "/Addon Scenery/Field/scenery/Field.bgl")
+            File.Delete(SimRoot & "/" & sFS & "/Addon Scenery/Field/scenery/Field.bgl")
         Next
         MakeArrayFrom(f, {"<47.5|-122.25|100F|90", "Omni|0|10|0|Blue", "/>", "<95.5|10|0|0", "Omni|0|10|0|Blue", "/>"})
         Assert.Equal({"Invalid latitude at Line 4"}, Messages)
         Assert.False(File.Exists("Lib/Arrays/Field.xml"))
-        Assert.False(File.Exists(Path.GetTempPath() & "aflt-sim/FSX/Addon Scenery/Field/scenery/Field.bgl"))
+        Assert.False(File.Exists(SimRoot & "/FSX/Addon Scenery/Field/scenery/Field.bgl"))
         f.Close()
     End Sub
 

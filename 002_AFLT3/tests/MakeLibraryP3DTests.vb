@@ -44,7 +44,7 @@ Public Class MakeLibraryP3DTests
             Assert.True(File.Exists(sAddOn & "/" & sFile), sFile)
         Next
         Assert.Contains("title=KTST_E8_Light", File.ReadAllText(sAddOn & "/SimObjects/KTST/Sim.cfg"))
-        Assert.True(File.Exists(Path.GetTempPath() & "aflt-sim/P3Dv4/Addon Scenery/Field/scenery/AFLT_Lib_FSX_Bases.bgl"))
+        Assert.True(File.Exists(SimRoot & "/P3Dv4/Addon Scenery/Field/scenery/AFLT_Lib_FSX_Bases.bgl"))
         ' One SimObject per light, each with its type, place and visibility.
         Dim doc As New XmlDocument
         doc.Load(Directory.GetFiles(sAddOn & "/XML", "KTST (KTST (*)).xml").Single)

@@ -25,7 +25,7 @@ Public Class MakeLibraryTests
     ''' the target's scenery folder.</summary>
     Private Shared Function Make_Library_For(ByVal sTarget As String) As String
         Dim ml As MakeLibrary = OpenMakeLibrary(sTarget)
-        Dim sScenery As String = Path.GetTempPath() & "aflt-sim/" & sTarget & "/Addon Scenery/Field/scenery/"
+        Dim sScenery As String = SimRoot & "/" & sTarget & "/Addon Scenery/Field/scenery/"
         Assert.Equal(3, If(sTarget = "FS9", ml.lbModels_FS9, ml.lbModels_FSX).CheckedItems.Count)
         ml.btnGo.PerformClick()
         Assert.Equal({"Library will be saved to """ & Path.GetDirectoryName(sScenery) & """." & vbCrLf & vbCrLf}, Messages.Select(Function(s) s.Replace("\", "/")))

@@ -86,12 +86,24 @@ Public Module ProgramFolder
         Return Path.Combine(d.FullName, "stubs")
     End Function
 
-    ''' <summary>Lays out the stand-in simulators under the temp folder and returns their root.</summary>
-    Public Function StandInSimulators() As String
-        Dim sRoot As String = Path.Combine(Path.GetTempPath(), "aflt-sim")
-        Dim p As Process = Process.Start(New ProcessStartInfo("sh", """" & Path.Combine(StubsFolder(), "simulator", "setup.sh") & """ """ & sRoot & """ """ & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "FS9 Compilers") & """") With {.UseShellExecute = False})
+    ''' <summary>Where the stand-in simulators lie.</summary>
+    Public ReadOnly SimRoot As String = Path.Combine(Path.GetTempPath(), "aflt-sim")
+
+    ''' <summary>Lays out the stand-in simulators under SimRoot.</summary>
+    Public Sub StandInSimulators()
+        Dim p As Process = Process.Start(New ProcessStartInfo("sh", """" & Path.Combine(StubsFolder(), "simulator", "setup.sh") & """ """ & SimRoot & """ """ & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "FS9 Compilers") & """") With {.UseShellExecute = False})
         p.WaitForExit()
-        Return sRoot
+    End Sub
+
+    ''' <summary>Starts the main window on the stand-in simulators, without the update check, and
+    ''' lets it run through its startup tick.</summary>
+    Public Function StartMainPanel() As MainPanel
+        StandInSimulators()
+        File.WriteAllText("AFLT.ini", "No Check For Update=True")
+        Dim f As New MainPanel
+        f.Show()
+        RunUntil(Function() FSVersion.sPathFS(FSVersion.FSVER_FS9) <> "")
+        Return f
     End Function
 
     ''' <summary>Runs the Public Shared Sub sMethod of tClass in a program folder of its own.</summary>

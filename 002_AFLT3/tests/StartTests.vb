@@ -8,11 +8,8 @@ Public Class StartTests
     End Sub
 
     Public Shared Sub Start_Body()
-        Dim sSim As String = StandInSimulators()
-        File.WriteAllText("AFLT.ini", "No Check For Update=True")
-        Dim f As New MainPanel
-        f.Show()
-        RunUntil(Function() FSVersion.sPathFS(FSVersion.FSVER_FS9) <> "")
+        Dim f As MainPanel = StartMainPanel()
+        Dim sSim As String = SimRoot
 
         Assert.Equal("Airfield Lights Toolkit - Version 3.1.02(f)", f.Text)
         Assert.Equal(10, f.cbType_Light.Items.Count)
@@ -40,12 +37,8 @@ Public Class StartTests
     End Sub
 
     Public Shared Sub Invalid_Types_Body()
-        StandInSimulators()
-        File.WriteAllText("AFLT.ini", "No Check For Update=True")
         File.WriteAllLines("Types.txt", {"; comment", "Edge|Stake|OMNI|1||||||False|M|0/0.3/0", "Bad|Stake|NOSTYLE|1||||||False|M|0/0/0", "Later|Stake|OMNI|1||||||False|M|0/0/0"})
-        Dim f As New MainPanel
-        f.Show()
-        RunUntil(Function() Messages.Count > 0)
+        Dim f As MainPanel = StartMainPanel()
         Assert.Equal("""Types.txt"" contains an invalid entry at Line 3", Messages(0))
         Assert.Equal({"Edge"}, f.cbType_Light.Items.Cast(Of String).ToArray)
         f.Close()
