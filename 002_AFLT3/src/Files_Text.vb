@@ -105,8 +105,8 @@ Module Files_Text
                         ((fileBOM(0) = &HFF) AndAlso (fileBOM(1) = &HFE)) OrElse _
                         ((fileBOM(0) = &HFE) AndAlso (fileBOM(1) = &HFF)) OrElse _
                         ((fileBOM(0) = &H0) AndAlso (fileBOM(1) = &H0) AndAlso (fileBOM(2) = &HFE) AndAlso (fileBOM(3) = &HFF))) Then
-                    ' Any of the listed markers selects UTF-16 little-endian.
-                    Enc = System.Text.Encoding.Unicode
+                    ' The UTF-8 marker keeps UTF-8; any other listed marker selects UTF-16 little-endian.
+                    Enc = If(fileBOM(0) = &HEF, System.Text.Encoding.UTF8, System.Text.Encoding.Unicode)
                 End If
             Catch
             Finally

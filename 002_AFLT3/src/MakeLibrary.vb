@@ -266,8 +266,8 @@ Public Class MakeLibrary
         tbPath_XML.Enabled = fFSVer >= 4
         btnSelect_XML.Enabled = fFSVer >= 4
         lblFS9.Enabled = fFSVer < 4
-        Me.lbModels_FS9.Enabled = Me.lblFS9.Enabled
-        Me.btnCheckAll_FS9.Enabled = Me.lblFS9.Enabled
+        Me.lbModels_FS9.Enabled = fFSVer < 4
+        Me.btnCheckAll_FS9.Enabled = fFSVer < 4
         ' Checks in a disabled list are cleared so that they are not compiled. The target decides,
         ' not Enabled, which reads False while a modal box is open over the dialog.
         If Not fFSVer < 4 Then
@@ -276,8 +276,8 @@ Public Class MakeLibrary
             Next
         End If
         lblFSX.Enabled = fFSVer >= 1
-        lbModels_FSX.Enabled = lblFSX.Enabled
-        btnCheckAll_FSX.Enabled = lblFSX.Enabled
+        lbModels_FSX.Enabled = fFSVer >= 1
+        btnCheckAll_FSX.Enabled = fFSVer >= 1
         If Not fFSVer >= 1 Then
             For iModel As Integer = 0 To lbModels_FSX.Items.Count - 1
                 lbModels_FSX.SetItemChecked(iModel, False)

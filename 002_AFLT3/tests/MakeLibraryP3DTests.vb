@@ -26,6 +26,7 @@ Public Class MakeLibraryP3DTests
         ml.tbBaseFileName.Text = "AFLT_Lib"
         ml.tbPath_XML.Text = Path.GetFullPath("KTST.xml")
         Assert.Equal(aTypes.Length, ml.lbModels_FSX.CheckedItems.Count)
+        AnswerDelay = 400
         ml.btnGo.PerformClick()
         RunUntil(Function() Application.OpenForms.OfType(Of MessageBox_NonModal).Any)
         Assert.Equal("P3Dv4 light libraries created.", Application.OpenForms.OfType(Of MessageBox_NonModal).Single.lblMsg.Text)

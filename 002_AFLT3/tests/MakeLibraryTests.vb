@@ -27,6 +27,8 @@ Public Class MakeLibraryTests
         Dim ml As MakeLibrary = OpenMakeLibrary(sTarget)
         Dim sScenery As String = SimRoot & "/" & sTarget & "/Addon Scenery/Field/scenery/"
         Assert.Equal(3, If(sTarget = "FS9", ml.lbModels_FS9, ml.lbModels_FSX).CheckedItems.Count)
+        ' The dialog's timer runs while the box is open, as when a user reads it.
+        AnswerDelay = 400
         ml.btnGo.PerformClick()
         Assert.Equal({"Library will be saved to """ & Path.GetDirectoryName(sScenery) & """." & vbCrLf & vbCrLf}, Messages.Select(Function(s) s.Replace("\", "/")))
         RunUntil(Function() Application.OpenForms.OfType(Of MessageBox_NonModal).Any)
@@ -58,6 +60,20 @@ Public Class MakeLibraryTests
         Assert.Contains("Lights\Edge.mdl", File.ReadAllText("Lib/AFLT_Lib_FSX_Bases.xml"))
         ' The lights of FSX models are FS9 models.
         Assert.True(File.Exists(sScenery & "AFLT_Lib_FS9 (For FSX).bgl"))
+    End Sub
+
+    <Fact>
+    Public Sub Library_Made_Again_Into_The_Same_Folder()
+        RunInProgram(GetType(MakeLibraryTests), NameOf(Again_Body))
+    End Sub
+
+    Public Shared Sub Again_Body()
+        Dim sScenery As String = Make_Library_For("FS9")
+        Messages.Clear()
+        Application.OpenForms.OfType(Of MakeLibrary).Single.btnGo.PerformClick()
+        ' Only the "Library will be saved" box: the XML written again keeps its encoding.
+        Assert.Single(Messages)
+        Assert.True(File.Exists(sScenery & "AFLT_Lib_FS9.bgl"))
     End Sub
 
     <Fact>

@@ -16,6 +16,8 @@ Public Module ProgramFolder
     Public Answers As New Queue(Of DialogResult)
     ''' <summary>Texts typed into the next input boxes, in order; an empty queue cancels them.</summary>
     Public Inputs As New Queue(Of String)
+    ''' <summary>How long a message box stays open before it is answered, in ms.</summary>
+    Public AnswerDelay As Integer = 0
     Private WithEvents tmrDialogs As Timer
 
     Public Function Main(ByVal args() As String) As Integer
@@ -34,6 +36,8 @@ Public Module ProgramFolder
     Private Sub AnswerDialogs() Handles tmrDialogs.Tick
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList
             If f.GetType.Name = "MessageBoxForm" Then
+                If f.Tag Is Nothing Then f.Tag = Now
+                If Now < CDate(f.Tag).AddMilliseconds(AnswerDelay) Then Continue For
                 Dim sText As String = CStr(f.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f))
                 Messages.Add(sText)
                 Dim answer As DialogResult = If(Answers.Count > 0, Answers.Dequeue, DialogResult.OK)
