@@ -431,6 +431,7 @@ Partial Module Common
                 "Guid to Call=" & model.Guid_Call & vbCrLf &
                 "Guid to Attach=" & model.Guid_Attach & vbCrLf &
                 "Light Only=" & model.LightOnly.ToString & vbCrLf &
+                "All in One=" & model.AttToScenery.ToString & vbCrLf &
                 "Use Effect=" & sUseEffect & vbCrLf &
                 "No. Bulbs=" & model.QtyBulbs.ToString & vbCrLf
         sINI &= "Strobe Firing Sequence=" & model.Strobe_Sequence.ToString & vbCrLf &

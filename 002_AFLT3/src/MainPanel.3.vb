@@ -7,6 +7,7 @@ Partial Public Class MainPanel
 
     Private Sub InitializeElement(ByVal sLine As String)
         Dim i As Integer
+        Dim n As Single
 
         Dim sLeft As String
         Dim sRight As String
@@ -40,6 +41,8 @@ Partial Public Class MainPanel
                 chkAttToScenery.Checked = sRight.Equals("True", StringComparison.OrdinalIgnoreCase)
             ElseIf sLeft.Equals("All in One") Then
                 chkAttToScenery.Checked = sRight.Equals("True", StringComparison.OrdinalIgnoreCase)
+            ElseIf sLeft.Equals("Light Only") Then
+                chkLightOnly.Checked = sRight.Equals("True", StringComparison.OrdinalIgnoreCase)
             ElseIf sLeft.Equals("Guid to Call") Then
                 sGuid_Call = sRight
             ElseIf sLeft.Equals("Guid to Attach") Then
@@ -73,8 +76,8 @@ Partial Public Class MainPanel
                 Int32.TryParse(sRight, i)
                 tbBeacon_Period.Text = i.ToString
             ElseIf sLeft.Equals("Beacon On (sec.)") Then
-                Int32.TryParse(sRight.Replace(".", sDecSep), i)
-                tbBeacon_On_Sec.Text = i.ToString
+                Single.TryParse(sRight.Replace(".", sDecSep), n)
+                tbBeacon_On_Sec.Text = n.ToString
             ElseIf sLeft.Equals("Beacon Strobes/min.") Then
                 Int32.TryParse(sRight, i)
                 tbBeacon_Strobes.Text = i.ToString

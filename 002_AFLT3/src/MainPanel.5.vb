@@ -555,7 +555,7 @@ Partial Public Class MainPanel
         If tb.Text <> "" And Not tb.Text.Equals(STR_DEFAULT) Then                  '   If the contents contains a selection   
             Try
                 nParam = Integer.Parse(CType(sender, TextBox).Text, Globalization.NumberStyles.Integer)
-                If nParam > 0 Then       '   If > 0, store if in the appropriate variable
+                If nParam >= 0 Then       '   If >= 0, store if in the appropriate variable
                     If sender Is tbLOD_Range Then
                         If nParam = CInt(nParam) Then
                             nLOD_Range = CInt(nParam)

@@ -72,4 +72,33 @@ Public Class LibraryTests
         f2.Close()
     End Sub
 
+    <Fact>
+    Public Sub Element_Values_Come_Back_When_Selected()
+        RunInProgram(GetType(LibraryTests), NameOf(Element_Body))
+    End Sub
+
+    Public Shared Sub Element_Body()
+        Dim f As MainPanel = MakeArrayTests.StartWithLibrary()
+        MakeElement(f, "Rotating", "Beacon")
+        f.chkAttToScenery.Checked = True
+        f.chkLightOnly.Checked = True
+        f.tbBeacon_On_Sec.Text = "1.5"
+        TypeInto(f.tbLOD_Range, "3")
+        f.btnGo.PerformClick()
+        MakeElement(f, "Edge", "Omni")
+        f.chkLightOnly.Checked = False
+        Messages.Clear()
+        f.cbElement.SelectedItem = "Rotating"
+        Assert.Empty(Messages)
+        Assert.True(f.chkAttToScenery.Checked And f.chkLightOnly.Checked)
+        Assert.Equal({"1.5", "3"}, {f.tbBeacon_On_Sec.Text, f.tbLOD_Range.Text})
+        Assert.True(f.btnGo.Enabled)
+        ' An element attached to scenery is left out of the FSX list.
+        f.btnMakeLibrary.PerformClick()
+        Dim ml As MakeLibrary = Application.OpenForms.OfType(Of MakeLibrary).Single
+        ml.gbSave.Controls.OfType(Of RadioButton).First(Function(rb) rb.Text = "FSX").Checked = True
+        Assert.Equal({"Edge"}, ml.lbModels_FSX.Items.Cast(Of String).Where(Function(s) s <> ""))
+        Assert.Contains("Rotating", ml.lbModels_FS9.Items.Cast(Of String))
+    End Sub
+
 End Class
