@@ -256,7 +256,8 @@ Partial Public Class MainPanel
         Dim sName As String
         '----------------------------------------------------------------
 
-        If (sPath_LibraryFolder <> "") And sPath_LibraryFolder.Equals(cbPath_Library.Text) = False Then
+        ' Select saves before its dialog, since the box and the path change together after it.
+        If (sPath_LibraryFolder <> "") And (sender Is btnSelect_Library Or sPath_LibraryFolder.Equals(cbPath_Library.Text) = False) Then
             SaveGuidsUsed()
             SaveLibraryINI()
         End If
@@ -342,6 +343,7 @@ Partial Public Class MainPanel
                 For nIndex = cbPath_Library.Items.Count - 1 To 1 Step -1
                     If cbPath_Library.Text.Equals(cbPath_Library.Items(nIndex).ToString, StringComparison.OrdinalIgnoreCase) = True Then cbPath_Library.Items.RemoveAt(nIndex)
                 Next
+                cbPath_Library.SelectedIndex = 0
 
                 tbPath_SceneryFolder.Text = ""
                 tbSimObjects_ID.Text = ""

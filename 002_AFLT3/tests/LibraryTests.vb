@@ -72,6 +72,49 @@ Public Class LibraryTests
         f2.Close()
     End Sub
 
+    ''' <summary>Answers the next folder dialog with sFolder, or cancels it when sFolder is Nothing.</summary>
+    Private Shared Sub PickFolder(ByVal sFolder As String)
+        Dim tmr As New Timer With {.Interval = 50}
+        AddHandler tmr.Tick, Sub()
+                                 Dim d As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) x.GetType.Name = "DialogForm" AndAlso x.Visible)
+                                 If d IsNot Nothing Then
+                                     tmr.Stop()
+                                     Dim owner As Object = d.GetType.GetField("owner", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(d)
+                                     If sFolder IsNot Nothing Then GetType(FolderBrowserDialog).GetField("selectedPath", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(owner, sFolder)
+                                     d.DialogResult = If(sFolder Is Nothing, DialogResult.Cancel, DialogResult.OK)
+                                 End If
+                             End Sub
+        tmr.Start()
+    End Sub
+
+    <Fact>
+    Public Sub Switching_Libraries_Saves_The_One_Left_And_Loads_The_One_Picked()
+        RunInProgram(GetType(LibraryTests), NameOf(Switch_Body))
+    End Sub
+
+    Public Shared Sub Switch_Body()
+        Dim f As MainPanel = MakeArrayTests.StartWithLibrary()
+        Dim sA As String = Path.GetFullPath("Lib"), sB As String = Path.GetFullPath("LibB")
+        Directory.CreateDirectory(sB)
+        f.tbSimObjects_ID.Text = "KA"
+        TypeInto(f.tbYBias_Wigwag, "26")
+        PickFolder(sB)
+        f.btnSelect_Library.PerformClick()
+        Assert.Equal(sB, f.cbPath_Library.Text)
+        Assert.Contains("yBias_Wigwag=26", File.ReadAllLines("Lib/Library.ini"))
+        ' Select, then Cancel, keeps what was typed.
+        f.tbSimObjects_ID.Text = "KB"
+        PickFolder(Nothing)
+        f.btnSelect_Library.PerformClick()
+        Assert.Equal("KB", f.tbSimObjects_ID.Text)
+        ' Each library picked from the list loads.
+        For Each sLib As String In {sA, sB, sA, sB}
+            f.cbPath_Library.SelectedIndex = f.cbPath_Library.Items.IndexOf(sLib)
+            Assert.Equal(If(sLib = sA, "KA", "KB"), f.tbSimObjects_ID.Text)
+        Next
+        Assert.Empty(Messages)
+    End Sub
+
     <Fact>
     Public Sub Element_Values_Come_Back_When_Selected()
         RunInProgram(GetType(LibraryTests), NameOf(Element_Body))
