@@ -573,11 +573,11 @@ Public Class DumpToFile
 
 
             ' Starting the file by name opens it with whatever program the system associates with
-            ' it.
+            ' it. Mono does not hand a file that is no program on to xdg-open, so it is called there.
             If bReturn And bNotepad And bEnd Then
                 Try
                     p.EnableRaisingEvents = True
-                    p.StartInfo.FileName = sFileName_
+                    If Type.GetType("Mono.Runtime") Is Nothing Then p.StartInfo.FileName = sFileName_ Else p.StartInfo.FileName = "xdg-open" : p.StartInfo.Arguments = """" & sFileName_.Replace("\", "/") & """"
                     p.StartInfo.WindowStyle = ProcessWindowStyle.Normal
                     p.Start()
                     p.WaitForInputIdle()
