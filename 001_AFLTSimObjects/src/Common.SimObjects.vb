@@ -75,13 +75,14 @@ Partial Module Common
 
     Friend listAirports As New List(Of Airport)
     Friend listSimObjects As New List(Of SimObject)
-    Friend iSimObjects_Split_Start, iSimObjects_Split_End As Integer
-    Friend iSimObjects_Approach_Start, iSimObjects_Approach_End As Integer
-    Friend iSimObjects_Strobe_Start, iSimObjects_Strobe_End As Integer
-    Friend iSimObjects_PAPI_Start, iSimObjects_PAPI_End As Integer
-    Friend iSimObjects_Wigwag_Start, iSimObjects_Wigwag_End As Integer
-    Friend iSimObjects_Beacon_Start, iSimObjects_Beacon_End As Integer
-    Friend iSimObjects_Omni_Start, iSimObjects_Omni_End As Integer
+    ' Each group is empty (End = Start - 1) until an AFLT file fills it.
+    Friend iSimObjects_Split_Start As Integer, iSimObjects_Split_End As Integer = -1
+    Friend iSimObjects_Approach_Start As Integer, iSimObjects_Approach_End As Integer = -1
+    Friend iSimObjects_Strobe_Start As Integer, iSimObjects_Strobe_End As Integer = -1
+    Friend iSimObjects_PAPI_Start As Integer, iSimObjects_PAPI_End As Integer = -1
+    Friend iSimObjects_Wigwag_Start As Integer, iSimObjects_Wigwag_End As Integer = -1
+    Friend iSimObjects_Beacon_Start As Integer, iSimObjects_Beacon_End As Integer = -1
+    Friend iSimObjects_Omni_Start As Integer, iSimObjects_Omni_End As Integer = -1
 
     Friend sc As SimConnect
     Friend bStarted As Boolean

@@ -103,7 +103,7 @@ Public Class MainPanel
     End Sub
 
     ''' <summary>Keeps the eyepoint and the sky, and works out each airport's Open, Active and PCL_On
-    ''' from its operating hours (local HHMM) and PCL trigger radio.</summary>
+    ''' from its operating hours (local minutes after midnight) and PCL trigger radio.</summary>
     Private Sub SimData_Received(sender As SimConnect, data As SIMCONNECT_RECV_SIMOBJECT_DATA)
         Dim sim As SimData = CType(data.dwData(0), SimData)
         nEyepoint_Lat = sim.Lat
@@ -112,7 +112,7 @@ Public Class MainPanel
         nEyepoint_Alt_F = CSng(sim.Alt_F)
         fTOD = CInt(sim.TimeOfDay)
         nVisibility_M = sim.Visibility_M
-        Dim nTime As Integer = CInt(Math.Floor(sim.LocalTime / 3600)) * 100 + CInt(Math.Floor(sim.LocalTime Mod 3600 / 60))
+        Dim nTime As Integer = CInt(Math.Floor(sim.LocalTime / 60))
 
         For Each ap As Airport In listAirports
             ap.Active = ap.PosnKnown

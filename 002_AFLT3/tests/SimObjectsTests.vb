@@ -3,7 +3,7 @@ Imports SO = AFLT_SimObjects_
 
 Public Class SimObjectsTests
 
-    Private Const AIRPORT As String = "<AFLT><Airport ident=""KTST"" lat=""47.5"" lon=""-122.3""><PCL Clicks=""0"" Trigger="""" Tune="""" AutoOff=""0""/><OperatingHours Opens=""0600"" Closes=""2200""/></Airport>"
+    Private Const AIRPORT As String = "<AFLT><Airport ident=""KTST"" lat=""47.5"" lon=""-122.3""><PCL Clicks=""0"" Trigger="""" Tune="""" AutoOff=""0""/><OperatingHours Opens=""360"" Closes=""1320""/></Airport>"
 
     ''' <summary>Points the SimConnect stand-in at a folder of this run; with bRunning its state file
     ''' says the simulator runs.</summary>
@@ -37,9 +37,9 @@ Public Class SimObjectsTests
         f.Show()
         Dim nLines As Integer = 0
         ' Above the slope all white, then one more red box at each band, all red below; past the
-        ' vertical spread and while the airport is closed, dark.
+        ' vertical spread and while the airport is closed (06:00 to 22:00 in minutes), dark.
         For Each aStep As Integer() In {({425, 43200, &H55}), ({352, 43200, &H95}), ({317, 43200, &HA5}), ({280, 43200, &HA9}),
-                                        ({180, 43200, &HAA}), ({1300, 43200, 0}), ({425, 43200, &H55}), ({425, 82800, 0})}
+                                        ({180, 43200, &HAA}), ({1300, 43200, 0}), ({425, 43200, &H55}), ({425, 82800, 0}), ({425, 50400, &H55}), ({425, 18000, 0})}
             SetEye(328 + aStep(0), aStep(1))
             RunUntil(Function() File.Exists("sim/simconnect.log") AndAlso File.ReadAllLines("sim/simconnect.log").Length > nLines + 1)
             Dim asLog() As String = File.ReadAllLines("sim/simconnect.log")
@@ -50,18 +50,41 @@ Public Class SimObjectsTests
         f.Close()
     End Sub
 
+    ''' <summary>Starts the program on an XML folder whose one file is not AFLT; it is reported. An
+    ''' error box that comes back after every answer ends the run.</summary>
+    Private Shared Function Start_On_A_File_Not_AFLT(ByVal bRunning As Boolean) As SO.MainPanel
+        StandInSimulator(bRunning)
+        Directory.CreateDirectory("XML")
+        File.WriteAllText("XML/Other.xml", "<AFLT><Lights/></AFLT>")
+        WhenShown(Of SO.MainPanel)(Sub(x)
+                                       Console.WriteLine("Boxes: " & String.Join(" | ", Messages))
+                                       Environment.Exit(1)
+                                   End Sub, Function(x) Messages.Count > 1)
+        Dim f As New SO.MainPanel
+        f.Show()
+        Assert.Equal("""" & Application.StartupPath & "/XML/Other.xml"" does not appear to be an AFLT SimObjects XML file.", Messages.Single)
+        Return f
+    End Function
+
+    <Fact>
+    Public Sub A_File_That_Is_Not_AFLT_Switches_Nothing()
+        RunInProgram(GetType(SimObjectsTests), NameOf(Not_AFLT_Running_Body))
+    End Sub
+
+    Public Shared Sub Not_AFLT_Running_Body()
+        Dim f As SO.MainPanel = Start_On_A_File_Not_AFLT(True)
+        RunUntil(Function() SO.Common.nTicks_20ms > 100)
+        Assert.Single(Messages)
+        f.Close()
+    End Sub
+
     <Fact>
     Public Sub A_File_That_Is_Not_AFLT_Is_Reported_And_The_Wait_Aborted()
         RunInProgram(GetType(SimObjectsTests), NameOf(Not_AFLT_Body))
     End Sub
 
     Public Shared Sub Not_AFLT_Body()
-        StandInSimulator(False)
-        Directory.CreateDirectory("XML")
-        File.WriteAllText("XML/Other.xml", "<AFLT><Lights/></AFLT>")
-        Dim f As New SO.MainPanel
-        f.Show()
-        Assert.Equal("""" & Application.StartupPath & "/XML/Other.xml"" does not appear to be an AFLT SimObjects XML file.", Messages.Single)
+        Dim f As SO.MainPanel = Start_On_A_File_Not_AFLT(False)
         RunUntil(Function() Application.OpenForms.OfType(Of SO.MessageBox_NonModal).Any)
         Dim box As SO.MessageBox_NonModal = Application.OpenForms.OfType(Of SO.MessageBox_NonModal).Single
         Assert.Equal("Waiting for the simulator...", box.lblMsg.Text)
