@@ -150,7 +150,7 @@ Partial Public Class MainPanel
 
         ' LOD settings apply only once an element is named.
         lblLOD.Enabled = (cbElement.Text <> "")
-        gbLOD.Enabled = lblLOD.Enabled
+        gbLOD.Enabled = (cbElement.Text <> "")
 
         lblColor.Enabled = bEnable_Color_Front
         lblColor_Front.Enabled = bEnable_Color_Front
@@ -422,6 +422,9 @@ Partial Public Class MainPanel
             If sPath_LibraryFolder <> "" Then
                 sINI_Lib = sPath_LibraryFolder
                 sPath_LibraryFolder = "" : cbPath_Library.Text = "" : cbPath_Library.SelectedIndex = -1
+                ' Mono keeps the text last matched to a list item and raises TextChanged only when it
+                ' changes, so the library loaded before would not load again; it is cleared as well.
+                GetType(Control).GetField("text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.SetValue(cbPath_Library, "")
                 MsgBox("Library folder """ & sINI_Lib & """ does not exist")
             End If
         End If

@@ -113,6 +113,15 @@ Public Class LibraryTests
             Assert.Equal(If(sLib = sA, "KA", "KB"), f.tbSimObjects_ID.Text)
         Next
         Assert.Empty(Messages)
+        ' After a folder that does not exist, the library loaded before loads again, pasted or picked.
+        For Each bPick As Boolean In {False, True}
+            f.cbPath_Library.Text = Path.GetFullPath("NoSuchLib")
+            Assert.False(f.btnMakeLibrary.Enabled)
+            If bPick Then f.cbPath_Library.SelectedIndex = f.cbPath_Library.Items.IndexOf(sB) Else f.cbPath_Library.Text = sB
+            Assert.True(f.btnMakeLibrary.Enabled)
+            Assert.Equal("KB", f.tbSimObjects_ID.Text)
+        Next
+        Assert.Equal(2, Messages.Count)
     End Sub
 
     <Fact>
@@ -136,6 +145,15 @@ Public Class LibraryTests
         Assert.True(f.chkAttToScenery.Checked And f.chkLightOnly.Checked)
         Assert.Equal({"1.5", "3"}, {f.tbBeacon_On_Sec.Text, f.tbLOD_Range.Text})
         Assert.True(f.btnGo.Enabled)
+        ' After the LOD check's message the row can be corrected and saved.
+        f.Activate() : f.tbLOD_Size_Min.Focus()
+        f.tbLOD_Size_Min.Text = "abc"
+        f.tbLOD_Size_Max.Focus()
+        Assert.Equal("Must be 0 or a valid positive number..", Messages.Single)
+        Assert.True(f.tbLOD_Size_Min.Enabled)
+        TypeInto(f.tbLOD_Size_Min, "4")
+        f.btnGo.PerformClick()
+        Assert.Contains("LOD-Variable Size - Min (m.)=4", File.ReadAllLines("Lib/INI/Rotating.ini"))
         ' An element attached to scenery is left out of the FSX list.
         f.btnMakeLibrary.PerformClick()
         Dim ml As MakeLibrary = Application.OpenForms.OfType(Of MakeLibrary).Single

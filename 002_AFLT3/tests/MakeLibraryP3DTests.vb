@@ -39,7 +39,13 @@ Public Class MakeLibraryP3DTests
     End Sub
 
     Public Shared Sub P3D_Body()
+        ' A library made for P3D before has its effects forced; every light type still saves.
+        Directory.CreateDirectory("Lib")
+        File.WriteAllText("Lib/Library.ini", "Override - Effects=True")
         Dim sAddOn As String = Make_P3D_Library(True)
+        For Each sFile As String In {"INI/E1.ini", "Lights/E1_Light.mdl", "INI/E7.ini", "Lights/E7_Light.mdl"}
+            Assert.True(File.Exists("Lib/" & sFile), sFile)
+        Next
         For Each sFile As String In {"AFLT (SimObjects).exe", "LockheedMartin.Prepar3D.SimConnect.dll", "add-on.xml", "Effects/fx_AFLT_White.fx",
                                      "SimObjects/KTST/Texture/Lights_Calnonex.dds", "SimObjects/KTST/Model.E3_Light/model.cfg", "SimObjects/KTST/Model.E3_Light/E3_Light.mdl"}
             Assert.True(File.Exists(sAddOn & "/" & sFile), sFile)
