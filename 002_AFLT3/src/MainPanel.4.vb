@@ -149,8 +149,9 @@ Partial Public Class MainPanel
         cbType_Light.Enabled = bLibrary
 
         ' LOD settings apply only once an element is named.
-        lblLOD.Enabled = (cbElement.Text <> "")
-        gbLOD.Enabled = (cbElement.Text <> "")
+        b = (cbElement.Text <> "")
+        lblLOD.Enabled = b
+        gbLOD.Enabled = b
 
         lblColor.Enabled = bEnable_Color_Front
         lblColor_Front.Enabled = bEnable_Color_Front
