@@ -1,4 +1,4 @@
-Imports LockheedMartin.Prepar3D.SimConnect
+﻿Imports LockheedMartin.Prepar3D.SimConnect
 
 Module Control
 
@@ -314,11 +314,12 @@ Module Control
     End Function
 
     Private Function Flash(simobject As SimObject, duration_flash As Integer) As Boolean
-        ' One cycle is Duration_Seq*50 ticks, so 2 gives 100. Each SeqNum starts (cycle Mod 8)
-        ' ticks after the previous one: 100 Mod 8 = 4, so SeqNum 3 starts at tick 12. The window
-        ' is inclusive, lasting duration_flash + 1 ticks. Duration_Seq must not be 0.
+        ' One cycle is Duration_Seq*50 ticks, so 2 gives 100. Each SeqNum starts an eighth of the
+        ' cycle (cycle \ 8) after the previous one, eight steps round: 100 \ 8 = 12, so SeqNum 3
+        ' starts at tick 36. The window is inclusive, lasting duration_flash + 1 ticks.
+        ' Duration_Seq must not be 0.
         Dim total_spread As Integer = simobject.Duration_Seq * 50
-        Dim phase As Integer = (total_spread Mod 8) * simobject.SeqNum
+        Dim phase As Integer = (total_spread \ 8) * (simobject.SeqNum Mod 8)
         Dim time As Integer = nTicks_20ms Mod total_spread
 
         Return time >= phase AndAlso time <= phase + duration_flash

@@ -88,6 +88,7 @@ Partial Class MessageBox_NonModal
         'moving message box
         frmMessageBox = New MessageBox_NonModal
         If nCloseAfter > 0 Then
+            RemoveHandler tmrMessageBox.Tick, AddressOf CloseMessageBox
             AddHandler tmrMessageBox.Tick, AddressOf CloseMessageBox
             tmrMessageBox.Interval = nCloseAfter
             tmrMessageBox.Start()
@@ -135,7 +136,7 @@ Partial Class MessageBox_NonModal
     Private Sub btnAbort_Click(sender As Object, e As EventArgs) Handles btnAbort.Click
         tmrMessageBox.Stop()
         bAbort = True
-        Close()
+        CloseBox()
     End Sub
 
 End Class

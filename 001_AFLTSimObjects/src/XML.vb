@@ -31,11 +31,11 @@ Module XML
             Try
                 XMLDoc.Load(xmlFilename)
                 If (XMLDoc.ChildNodes.Count > 0) Then
-                    ' The AFLT element must be the document's first child node. A file whose first
-                    ' node is anything else, such as a declaration or comment, is skipped without
+                    ' The AFLT element must be the document's root element; a declaration or
+                    ' comment may stand before it. A file with another root is skipped without
                     ' a message.
-                    If XMLDoc.FirstChild.Name.Equals("AFLT", System.StringComparison.OrdinalIgnoreCase) Then
-                        XMLNode = XMLDoc.FirstChild.FirstChild
+                    If XMLDoc.DocumentElement.Name.Equals("AFLT", System.StringComparison.OrdinalIgnoreCase) Then
+                        XMLNode = XMLDoc.DocumentElement.FirstChild
                         ' -1 means no airport yet. It stays -1 when the first element is not
                         ' Airport or has no ident, and the file is then reported as not an AFLT
                         ' file.
@@ -76,7 +76,7 @@ Module XML
                         If i >= 0 Then Common.listAirports(i).PosnKnown = Common.listAirports(i).PosnKnown Or (blnLatKnown And blnLonKnown)
                         If i >= 0 Then
                             airport = Common.listAirports(i)
-                            For Each xmlelement As System.Xml.XmlElement In XMLNode
+                            For Each xmlelement As System.Xml.XmlElement In XMLNode.SelectNodes("*")
                                 If xmlelement.Name.Equals("OperatingHours") Then
                                     For Each xmlAttribute As System.Xml.XmlAttribute In xmlelement.Attributes
                                         If xmlAttribute.Name.Equals("Opens", System.StringComparison.OrdinalIgnoreCase) Then

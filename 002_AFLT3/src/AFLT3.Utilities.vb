@@ -27,11 +27,11 @@ Friend Module Utilities
                     list.RemoveAt(nItem)
                 End If
             Next
+            Dim I As Integer
+            For I = 0 To list.Count - 1
+                list_str.Add(list(I).ToString)
+            Next
         End If
-        Dim I As Integer
-        For I = 0 To list.Count - 1
-            list_str.Add(list(I).ToString)
-        Next
         Return list_str
     End Function
 
@@ -187,12 +187,12 @@ Friend Module Utilities
 
     Friend Sub AddListToString(ByRef list As List(Of String), ByRef sMsg As String)
         Dim sItem As String
-        ' Each item is appended to sMsg followed by a line break, and only the final character is
-        ' then removed.
+        ' Each item is appended to sMsg followed by a line break, and the last line break is then
+        ' removed.
         For Each sItem In list
             sMsg &= sItem & vbNewLine
         Next
-        sMsg = sMsg.Substring(0, sMsg.Length - 1)
+        If list.Count > 0 Then sMsg = sMsg.Substring(0, sMsg.Length - vbNewLine.Length)
     End Sub
 
     Friend Sub AddStringToList(ByVal s As String, ByRef list As List(Of String))
@@ -859,7 +859,7 @@ End Function
                 lv.Items.Add(listItem)
             End If
         Next
-        If listItems.Count < 2 Then lv.Items.Add("")
+        If listItems.Count < 2 Then lv.Items.Add("").SubItems(0).Tag = ""
         For nItem = 0 To aTitles.Count - 1
             lv.Columns.Add(aTitles(nItem).Trim, nColWidth(nItem) + 10, HorizontalAlignment.Left)
         Next
@@ -925,7 +925,7 @@ End Function
                         ' each width. The caller's array sees the new widths.
                         nColWidth(nSubItem) += CInt((lv.Width - nSpace - 20) * nColWidth(nSubItem) / nSpace)
                         For nRow = 0 To lv.Items.Count - 1
-                            If nRow < lv.Items(nRow).SubItems.Count Then
+                            If nRow < lv.Items.Count Then
                                 If nSubItem < lv.Items(nRow).SubItems.Count Then
                                     ' Truncation always starts from Tag, so repeated calls do not
                                     ' shorten already shortened text.
@@ -982,10 +982,10 @@ End Function
         If bFocus Then
 
             If IsNumeric(tb.Text) Or (tb.Text = "" And bBlankOnZero) Then
-                ' Val always reads a period as the decimal point. The stored value is the shown
-                ' value times k. Example: k 1000 and "2.5" store 2500. Text that is not numeric
-                ' counts as 0.
-                dTb = Val(tb.Text) * k
+                ' The text is read in the system's number format, as IsNumeric accepted it. The
+                ' stored value is the shown value times k. Example: k 1000 and "2.5" store 2500.
+                ' Text that is not numeric counts as 0.
+                dTb = If(tb.Text = "", 0, CDbl(tb.Text)) * k
                 If bBlankOnZero And dTb = 0 Then tb.Text = ""
             Else
                 dTb = 0

@@ -123,6 +123,7 @@ Partial Module Common
                 listBranches.RemoveAt(0)
 
                 Do While iPos < iEnd
+                    If bVisited(iPos) Then Exit Do
                     nOp = BitConverter.ToUInt16(data, iPos)
                     If nOp = opcode Then
                         nCount += 1
@@ -132,7 +133,6 @@ Partial Module Common
                         End If
                     End If
 
-                    If bVisited(iPos) Then Exit Do
                     bVisited(iPos) = True
 
                     iNext = iPos + OpCodeSize(nOp, data, iPos)
@@ -178,13 +178,14 @@ Partial Module Common
                         ' run of bad opcodes shows at most one message.
                         If Not listErrors.Contains(iPos) Then
                             listErrors.Add(iPos)
+                            iNext = iPos + 2
                             If Not bErrorShown AndAlso MsgBox("Unknown opcode (""" & nOp.ToString("x2") & """) at address 0h" & iPos.ToString("x8") & ".", MsgBoxStyle.OkCancel) = MsgBoxResult.Cancel Then
                                 End
                             Else
                                 bErrorShown = True
                             End If
                         Else
-                            iNext += 2
+                            iNext = iPos + 2
                         End If
                     End If
                     iPos = iNext
@@ -340,9 +341,9 @@ Partial Module Common
                             Single.TryParse(sValue.Replace(".", sDecSep), oModel.Size_Min)
                         ElseIf sKey.Equals(INI_LOD_SIZE_MAX, StringComparison.OrdinalIgnoreCase) Then
                             Single.TryParse(sValue.Replace(".", sDecSep), oModel.Size_Max)
-                            If oModel.Range_NM > 100.0F Then oModel.Range_NM = Math.Max(oModel.Range_NM / 1670.0F, 1.0F)
                         ElseIf sKey.Equals(INI_LOD_RANGE, StringComparison.OrdinalIgnoreCase) Then
                             Single.TryParse(sValue.Replace(".", sDecSep), oModel.Range_NM)
+                            If oModel.Range_NM > 100.0F Then oModel.Range_NM = Math.Max(oModel.Range_NM / 1670.0F, 1.0F)
                         ElseIf sKey.Equals(INI_GUID_CALL, StringComparison.OrdinalIgnoreCase) Then
                             oModel.Guid_Call = sValue
                         ElseIf sKey.Equals(INI_GUID_ATTACH, StringComparison.OrdinalIgnoreCase) Then

@@ -102,7 +102,7 @@ Module Common
     ''' Position n holds the type name for TYPE_FLAG value n, from 1 to 10, and position 0 is
     ''' "NONE". TYPE_FLAG_NONE is -1, not 0, so check for it before indexing.
     ''' </summary>
-    Friend A_TYPE_STRING() As String = {"NONE", TYPE_STRING_OMNI, TYPE_STRING_SPLIT, TYPE_STRING_APPROACH, TYPE_STRING_PAPI, TYPE_STRING_VASI, TYPE_STRING_STROBE, "STRONE_UNI", TYPE_STRING_WIGWAG, TYPE_STRING_BEACON, TYPE_STRING_BEACON_S}
+    Friend A_TYPE_STRING() As String = {"NONE", TYPE_STRING_OMNI, TYPE_STRING_SPLIT, TYPE_STRING_APPROACH, TYPE_STRING_PAPI, TYPE_STRING_VASI, TYPE_STRING_STROBE, TYPE_STRING_STROBE_UNI, TYPE_STRING_WIGWAG, TYPE_STRING_BEACON, TYPE_STRING_BEACON_S}
 
     ''' <summary>
     ''' These values are positions in A_TYPE_STRING, and AddLightChars assigns them to Model.Type.
@@ -233,7 +233,7 @@ Module Common
     ''' <summary>
     ''' One color entry, built from a pipe-separated line "Name|RGB|Umin|Umax|Vmin|Vmax|Effect".
     ''' </summary>
-    Friend Class Color
+    <Serializable()> Friend Class Color
         Friend Name As String
         Friend RGB As String
         Friend Umin As Single
@@ -272,7 +272,7 @@ Module Common
             End If
         End Sub
 
-        Friend Function DeepCopy() As Model
+        Friend Function DeepCopy() As Color
             ' Clones an object
             Return Utilities.DeepCopy(Me)
         End Function

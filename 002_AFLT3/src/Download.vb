@@ -293,13 +293,19 @@ Module Download
         End If
     End Sub
 
+    Private Sub DownloadProgress(ByVal sender As Object, ByVal e As DownloadProgressChangedEventArgs)
+        ' Each piece received restarts the time-out, so only a download that stalls times out.
+        If tmrDownload IsNot Nothing Then tmrDownload.Stop() : tmrDownload.Start()
+    End Sub
+
     Private Sub DownloadFileAsync()
         ServicePointManager.Expect100Continue = True
-        ServicePointManager.SecurityProtocol = SecurityProtocolType.Ssl3 Or SecurityProtocolType.Tls
+        ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
         If tmrDownload Is Nothing Then MakeTimer(tmrDownload, TIMEOUT, AddressOf TimedOut)
         tmrDownload.Start()
         wc = New System.Net.WebClient
         AddHandler wc.DownloadFileCompleted, AddressOf DownloadComplete
+        AddHandler wc.DownloadProgressChanged, AddressOf DownloadProgress
         wc.CachePolicy = New Net.Cache.RequestCachePolicy(Net.Cache.RequestCacheLevel.NoCacheNoStore)
         wc.DownloadFileAsync(New System.Uri(sURL), sPath_Save)
     End Sub

@@ -325,9 +325,9 @@ Public Class DumpToFile
 
         'First page;
         If nPage_PrintPage = 1 Then
+            i_PrintPage = 0
             If lv IsNot Nothing Then
                 iStart = 0
-                i_PrintPage = 0
                 iGroup = -1
             End If
         End If
@@ -382,7 +382,7 @@ Public Class DumpToFile
                                 If j < lv.Items(iItem).SubItems.Count Then
                                     e.Graphics.DrawString(lv.Items(iItem).SubItems(j).Text, font_PrintPage_Item, _
                                     Brushes.Black, xPos, yPos)
-                                    xPos += nWidth(j) + 20
+                                    xPos += nWidth(j) + 15
                                 End If
                             Next
                             i_PrintPage += 1
@@ -390,7 +390,7 @@ Public Class DumpToFile
                             xPos = nB_PrintPage
                             ' Stop when the next row would not fit above the bottom margin.
                             ' Printing resumes from iStart on the next page.
-                            If yPos + nRowHeight_PrintPage + nX_PrintPage > e.PageBounds.Height - 25 Then Exit For
+                            If yPos + nRowHeight_PrintPage + nX_PrintPage > e.PageBounds.Height - 25 Then iStart = iItem + 1 : nPage_PrintPage += 1 : e.HasMorePages = True : Exit Sub
                         End If
                     Next
                     iStart = iItem + 1
@@ -408,7 +408,7 @@ Public Class DumpToFile
                         If j < lv.Items(iItem).SubItems.Count Then
                             e.Graphics.DrawString(lv.Items(iItem).SubItems(j).Text, font_PrintPage_Item, _
                             Brushes.Black, xPos, yPos)
-                            xPos += nWidth(j) + 20
+                            xPos += nWidth(j) + 15
                         End If
                     Next
                     i_PrintPage += 1
@@ -422,9 +422,9 @@ Public Class DumpToFile
 
         Else
             Dim nRowHeight As Integer = CInt(font_PrintPage_Item.GetHeight(e.Graphics))
-            ' Rows per page come from the page height less 100. For example, 1100 high with
-            ' 15-unit rows gives 1000 / 15, rounded to 67.
-            Do While i_PrintPage <= list.Count - 1 And nJ < CInt((e.PageBounds.Height - 100) / nRowHeight)
+            ' Rows per page come from the page height less 100 and the titles above them, in rows as
+            ' drawn. For example, 1100 high with 16-unit rows and no title gives 975 / 16, rounded to 61.
+            Do While i_PrintPage <= list.Count - 1 And nJ < CInt((e.PageBounds.Height - 100 - yPos) / nRowHeight_PrintPage)
                 e.Graphics.DrawString(list(i_PrintPage).ToString, font_PrintPage_Item, _
                         Brushes.Black, nB_PrintPage, yPos + nJ * nRowHeight_PrintPage)
                 nJ += 1

@@ -226,6 +226,7 @@ Module FSVersion
 
     Friend Function GetRunningVersion() As Int32
         ' Detects MSFS process, get main window descriptor
+        fFSVer = FSVER_NONE
         EnumWindows(AddressOf EnumWindowProc, 0)
         Return fFSVer
     End Function
@@ -309,7 +310,7 @@ Module FSVersion
     ''' Asks the user for bglcomp.exe and returns "" on cancel.
     ''' </summary>
     Friend Function GetCompilerPath_User(ByVal fFSVer As Int32) As String
-        Dim frDlg As New OpenFileDialog  'Prompt user to find bglcomp.exe
+        Dim frDlg As OpenFileDialog  'Prompt user to find bglcomp.exe
         Dim sVersion As String
         GetCompilerPath_User = ""
         sVersion = FSControls_MakeFSVerString(fFSVer)
@@ -318,8 +319,10 @@ Module FSVersion
         ' Repeats until the user cancels (empty name) or picks a file named bglcomp.exe. Only the
         ' name is checked, not the contents.
         While True
+            frDlg = New OpenFileDialog
             frDlg.CheckFileExists = False
             frDlg.Filter = "EXE Files (*.exe)|*.exe|All files (*.*)|*.*"
+            GetCompilerPath_User = ""
             If frDlg.ShowDialog = Windows.Forms.DialogResult.OK Then GetCompilerPath_User = frDlg.FileName
             frDlg.Dispose()
 
@@ -1624,7 +1627,7 @@ Module FSVersion
     End Sub
 
     Friend Sub FSControls_Enable_One(ByRef controls As List(Of FSControl), ByVal fFSver As Int32, ByVal bAnd As Boolean)
-        If fFSver > FSVER_NONE And fFSver <= controls.Count - 1 Then EnableControls(controls, fFSver, bAnd)
+        If fFSver > FSVER_NONE Then EnableControls(controls, fFSver, bAnd)
     End Sub
 
     Private Sub EnableControls(ByRef controls As List(Of FSControl), ByVal fFSver As Int32, ByVal bAnd As Boolean)
@@ -1891,7 +1894,7 @@ Module FSVersion
                 ' version's slot, or in slot 0 for FSVER_NONE.
                 If sender Is controls(n).btn Then
                     If controls(n).fsver <> FSVER_NONE Then
-                        If controls(n).value(controls(n).fsver) = "" Then
+                        If controls(n).value(controls(n).fsver) = "" AndAlso controls(n).fsver <= FSVER_TOP Then
                             fbDlg.SelectedPath = sPathFS(controls(n).fsver) & "\Addon Scenery"
                         Else
                             fbDlg.SelectedPath = controls(n).value(controls(n).fsver)
@@ -1910,7 +1913,7 @@ Module FSVersion
                             Else
                                 controls(n).value(0) = fbDlg.SelectedPath
                             End If
-                            controls(n).tb.Text = controls(n).value(controls(n).fsver)
+                            controls(n).tb.Text = sPath
                         End If
                         fbDlg.Dispose()
                     End If
@@ -1932,11 +1935,11 @@ Module FSVersion
                     Exit For
                 ElseIf sender Is controls(n).rb Then
                     controls(n).rb.Checked = CType(sender, RadioButton).Checked
-                    sPath = controls(n).value(n)
+                    sPath = controls(n).value(If(controls(n).fsver <> FSVER_NONE, controls(n).fsver, 0))
                     Exit For
                 ElseIf sender Is controls(n).chk Then
                     controls(n).chk.Checked = CType(sender, CheckBox).Checked
-                    sPath = controls(n).value(n)
+                    sPath = controls(n).value(If(controls(n).fsver <> FSVER_NONE, controls(n).fsver, 0))
                     Exit For
                 End If
             End If

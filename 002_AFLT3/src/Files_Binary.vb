@@ -1168,13 +1168,13 @@ Module Files_Binary
                                 End If
 
                                 'Move to the next record using the record size of this section
-                                For iHdrSize = SUBSECTSIZE.GetUpperBound(0) - 1 To 0 Step -1
+                                For iHdrSize = SUBSECTSIZE.GetUpperBound(0) To 0 Step -1
 
                                     If SUBSECTSIZE(iHdrSize, 0) = iID Then
                                         If SUBSECTSIZE(iHdrSize, 1) > 0 Then
                                             iOffset_SubSect += SUBSECTSIZE(iHdrSize, 1)
                                         Else
-                                            iOffset_SubSect += System.BitConverter.ToInt16(data, iCount + 2)
+                                            iOffset_SubSect += System.BitConverter.ToInt32(data, iOffset_SubSect + 2)
                                         End If
                                         Exit For
                                     End If
@@ -1362,6 +1362,7 @@ Module Files_Binary
         Dim iSect As Integer
         Dim iSubSect As Integer
         Dim iAirport As Integer
+        Dim bFound As Boolean = False
         Dim iNameData As Integer
 
         Dim aICAO As Integer
@@ -1480,6 +1481,7 @@ Module Files_Binary
                                                     End If
 
                                                     If sICAO = "" Then
+                                                        bFound = True
                                                         Exit For
                                                     End If
 
@@ -1495,13 +1497,13 @@ Module Files_Binary
 
                                         End If
 
-                                        If sICAO = "" Then
+                                        If bFound Then
                                             Exit For
                                         End If
 
                                     Next
 
-                                    If sICAO = "" Then
+                                    If bFound Then
                                         Exit For
                                     End If
 
@@ -1717,6 +1719,7 @@ Module Files_Binary
                 If Not stream Is Nothing AndAlso (nOffset = 0 OrElse stream.Seek(nOffset, IO.SeekOrigin.Begin) = nOffset) Then
                     'Write the data
                     stream.Write(buffer, nOffset, nBytesToWrite)
+                    If nOffset = 0 Then stream.SetLength(stream.Position)
                     WriteBinaryFile = stream.Position > nOffset
 
                 End If

@@ -254,7 +254,7 @@ Friend Module Files_General_IO
                 If sTemplate = TEMPLATE_TRAFFIC Then
                     sType = "compiled traffic"
                 Else
-                    sType = (sTemplate & "  ").Substring(1).Trim.ToLower & " text"
+                    sType = (sTemplate & "  ").Trim.ToLower & " text"
                 End If
                 vbResult = MsgBox("By convention, " & sType & " files have names begining with """ & sTemplate & """.  Do you wish this name to be prepended?", _
                                  MsgBoxStyle.YesNoCancel)
@@ -337,6 +337,10 @@ Friend Module Files_General_IO
 
         If dlgSave.ShowDialog = DialogResult.OK Then
             GetFileForSave = dlgSave.FileName
+            ' The caller's check may change the name, or return "" to abandon the save.
+            If callForCheck IsNot Nothing Then GetFileForSave = callForCheck(GetFileForSave)
+            ' Save path
+            If bUpdate AndAlso GetFileForSave <> "" Then ParseFilePath(GetFileForSave, sInitialDirectory, Nothing, Nothing)
         End If
         dlgSave.Dispose()
     End Function

@@ -266,7 +266,7 @@ Module Files_Text
 
         Dim i As Integer
         For i = listini.Count - 1 To 0 Step -1
-            If listini(i).StartsWith(sName) Then
+            If listini(i).StartsWith(sName & "=") Then
                 listini(i) = sName & "=" & sValue
                 Exit For
             End If

@@ -20,9 +20,11 @@ Friend Module Files_Zip
                     End If
                 End If
                 IsZip = ZipFile.IsZipFile(sFile, bCheckContents)
+                '-- a file that failed is checked again next time
+                If Not IsZip Then listZipsChecked.Remove(sFile)
                 If Not IsZip And bMsg Then MsgBox("The file """ & sFile & """ is not a .zip file type that can be extracted by this application.")
             Else
-                MsgBox("The file """ & sFile & """ does not exist")
+                If bMsg Then MsgBox("The file """ & sFile & """ does not exist")
             End If
         Catch ex As Exception
             If bMsg Then ExMessage("Unable to test file", sFile, ex.Message, True)
@@ -60,9 +62,8 @@ Friend Module Files_Zip
                     ' here, we extract every entry, but we could extract conditionally
                     ' based on entry name, size, date, checkbox status, etc.  
                     For Each e In zip
-                        ' No overwrite action is passed here, unlike the other extract calls,
-                        ' so existing files are handled by the library default.
-                        If EntryStaysInFolder(sFolder, e.FileName) Then e.Extract(sFolder)
+                        ' Existing files are overwritten, as in the other extract calls.
+                        If EntryStaysInFolder(sFolder, e.FileName) Then e.Extract(sFolder, ExtractExistingFileAction.OverwriteSilently)
                         ' This is set inside the loop, so an archive with no entries returns
                         ' 0, the same as a missing file. Otherwise it returns 1 on success and
                         ' -1 on any exception.
@@ -94,7 +95,7 @@ Friend Module Files_Zip
                         ' listEntries must hold names as ListZippedFiles returns them, such as
                         ' "maps\a.txt".
                         If listEntries.Contains(e.FileName.Replace("/", "\")) AndAlso EntryStaysInFolder(sFolder, e.FileName) Then
-                            e.Extract(sFolder)
+                            e.Extract(sFolder, ExtractExistingFileAction.OverwriteSilently)
                         End If
                     Next
                     UnzipFile_List = 1

@@ -191,7 +191,8 @@ Partial Public Class MainPanel
                         LType.Dims_M = True
                     ElseIf sDrvLine <> "F" Then
                         ' Only "M" or "F" are accepted, and "F" leaves Dims_M at its default. Any
-                        ' other value stops reading further entries.
+                        ' other value stops reading further entries, reporting this line.
+                        bContinue = True
                         Exit For
                     End If
 

@@ -191,7 +191,7 @@ Partial Public Class MainPanel
         lblSceneryFolderName.Location = New Point(tbPath_SceneryFolder.Location.X + (tbPath_SceneryFolder.Width - lblSceneryFolderName.Width) \ 2, lblSimObjects_ID.Location.Y)
 
         Y = Y + Me.FontHeight * 2
-        lblDivider_LibraryFolder.Location = New Point((Me.ClientSize.Width - lblDivider_PCL.Width) \ 2, Y)
+        lblDivider_LibraryFolder.Location = New Point((Me.ClientSize.Width - lblDivider_LibraryFolder.Width) \ 2, Y)
         Y = Y + Me.FontHeight * 2
 
         ' PreCodedLight

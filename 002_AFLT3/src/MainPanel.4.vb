@@ -113,7 +113,7 @@ Partial Public Class MainPanel
 
     Private Sub Configure_gbLOD(ByVal nMargin As Integer, ByVal lbl_tb As Integer)
 
-        Dim n_tbVert As Integer = (gbVisLimits.Height - FontHeight) \ 2 - 1
+        Dim n_tbVert As Integer = (gbLOD.Height - FontHeight) \ 2 - 1
         tbLOD_Size_Min.Width = FontHeight * 4
         tbLOD_Size_Max.Width = tbLOD_Size_Min.Width
         tbLOD_Range.Width = tbLOD_Size_Min.Width
@@ -124,7 +124,7 @@ Partial Public Class MainPanel
         lblLOD_Size_Max.Location = New Point(tbLOD_Size_Min.Location.X + tbLOD_Size_Min.Width + nMargin, n_tbVert + lbl_tb)
         tbLOD_Size_Max.Location = New Point(lblLOD_Size_Max.Location.X + lblLOD_Size_Max.Width + (nMargin \ 4), n_tbVert)
 
-        tbLOD_Range.Location = New Point(gbVisLimits.Width - tbLOD_Range.Width - (nMargin \ 2), n_tbVert)
+        tbLOD_Range.Location = New Point(gbLOD.Width - tbLOD_Range.Width - (nMargin \ 2), n_tbVert)
         lblLOD_Range.Location = New Point(tbLOD_Range.Location.X - lblLOD_Range.Width - (nMargin \ 4), n_tbVert + lbl_tb)
 
     End Sub
@@ -419,8 +419,9 @@ Partial Public Class MainPanel
             End If
         Else
             ' Clearing cbPath_Library.Text below raises TextChanged and runs this handler again
-            ' with an empty path. This guard keeps that second pass silent.
-            If sPath_LibraryFolder <> "" Then
+            ' with an empty path. This guard keeps that second pass silent, and leaves a path that
+            ' is still being typed into the box.
+            If sPath_LibraryFolder <> "" And Not cbPath_Library.Focused Then
                 sINI_Lib = sPath_LibraryFolder
                 sPath_LibraryFolder = "" : cbPath_Library.Text = "" : cbPath_Library.SelectedIndex = -1
                 ' Mono keeps the text last matched to a list item and raises TextChanged only when it
@@ -436,7 +437,10 @@ Partial Public Class MainPanel
     Private Sub tbSimobjects_ID_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles tbSimObjects_ID.TextChanged
         ' Setting Text again raises TextChanged once more. The text is already uppercase by then,
         ' so it does not loop.
+        ' The caret stays where the user is typing.
+        Dim nCaret As Integer = tbSimObjects_ID.SelectionStart
         tbSimObjects_ID.Text = tbSimObjects_ID.Text.ToUpper
+        tbSimObjects_ID.SelectionStart = nCaret
         sSimObjects_ID = tbSimObjects_ID.Text
         EnableControls()
     End Sub

@@ -101,9 +101,9 @@ Partial Public Class MainPanel
         If sName_Element <> "" Then
             sName_Base = sPath_Lights & "\" & sName_Element & ".mdl"
             If Not FileExists(sName_Base, False) Then  '  Does a base with this name already exist?
-                bNewElement = True              '  Nope.  OK to proceed to get the base.
                 cbElement.Items.Add(sName_Element)
                 cbElement.Text = sName_Element
+                bNewElement = True              '  Nope.  OK to proceed to get the base (set after the selection, which loads an element).
                 cbLightType_SelectedIndexChanged(Nothing, Nothing)    '  Use this to initiate the selection process.
             Else
                 MsgBox("Element """ & sName_Element & """ already exists in this library.")
@@ -202,7 +202,6 @@ Partial Public Class MainPanel
             If Not bError Then   ' Proceed with renaming or changing case on base file and configure changes on Ini file.
                 cbElement.Items.RemoveAt(cbElement.SelectedIndex)
                 cbElement.Items.Add(sElementNew)
-                cbElement.Text = sElementNew
 
                 sBaseOld = sElementOld   ' Since we've verified that there are no other base files with this name, we can simply rename it.
                 sBaseNew = sElementNew   ' Rename both with and without capitalization by copying them.
@@ -239,6 +238,7 @@ Partial Public Class MainPanel
                     End If
                     i += 1
                 Loop
+                cbElement.Text = sElementNew     ' Selected once renamed, since selecting loads its .ini.
                 Exit Do
             Else   '  Issue an error message IF necessary telling reason for not proceeding with name change.
                 If sFolder <> "" Then

@@ -694,7 +694,7 @@ Public Class MakeArray
               ElseIf Not sInfo.EndsWith("M", StringComparison.Ordinal) Then
                 sInfo += " "
               End If
-              nVal = Single.Parse(sInfo.Substring(0, sInfo.Length - 1).Trim) * nMult
+              nVal = Single.Parse(sInfo.Substring(0, sInfo.Length - 1).Trim.Replace(".", sDecSep)) * nMult
               If nIndex = 1 Then
                 nX = nVal
               ElseIf nIndex = 2 Then
@@ -907,7 +907,7 @@ Public Class MakeArray
             End If
           End If
 
-          If Not (nFlashes = 8 Or nFlashes = 16 Or nFlashes = 32) And nSequence <= nFlashes Then
+          If Not (nFlashes = 8 Or nFlashes = 16 Or nFlashes = 32) Or nSequence > nFlashes Then
             GetLightDef = "sequence/flashes number"
           End If
 

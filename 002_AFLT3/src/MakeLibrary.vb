@@ -108,6 +108,7 @@ Public Class MakeLibrary
         Else
             fSelectModelList = 1
         End If
+        RemoveHandler tmrSynchronize.Tick, AddressOf SynchronizeLBs
         tmrSynchronize.Stop()
         tmrSynchronize.Dispose()
         frmMakeLibrary.Dispose()
@@ -759,7 +760,8 @@ Public Class MakeLibrary
             With My.Forms.MessageBox_NonModal
                 .MsgBox_NonModal(sMsg, 0, 3000)
             End With
-        ElseIf Not bErrs AndAlso Not bAbort AndAlso listURLs.Count > 0 Then
+        End If
+        If Not bErrs AndAlso Not bAbort AndAlso listURLs.Count > 0 Then
             sErrs = "The following textures were Not found in the designated folder:" & vbCrLf
             For Each s As String In listURLs
                 sErrs = sErrs & vbCrLf & s
@@ -1137,10 +1139,10 @@ Public Class MakeLibrary
                 If Not ldResult.Guid Is Nothing Then
                     For Each xmlAttrib As XmlAttribute In element.Attributes
                         If xmlAttrib.Name.Equals("lat", StringComparison.OrdinalIgnoreCase) Then
-                            Double.TryParse(xmlAttrib.Value, ldResult.Lat)
+                            Double.TryParse(xmlAttrib.Value, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, ldResult.Lat)
                         End If
                         If xmlAttrib.Name.Equals("lon", StringComparison.OrdinalIgnoreCase) Then
-                            Double.TryParse(xmlAttrib.Value, ldResult.Lon)
+                            Double.TryParse(xmlAttrib.Value, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, ldResult.Lon)
                         End If
                         If xmlAttrib.Name.Equals("heading", StringComparison.OrdinalIgnoreCase) Then
                             ldResult.Hdg = xmlAttrib.Value

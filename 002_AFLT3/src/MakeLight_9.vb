@@ -151,7 +151,7 @@ Module MakeLight_9
 
     Private Function GetColorRGB(ByVal sColor As String) As String
 
-        Dim sRGB As String = "0FFFFFFh"     ' Defaults to white light when color not found 
+        Dim sRGB As String = "FFFFFF"     ' Defaults to white light when color not found 
 
         ' BinarySearch needs listColor sorted by Compare_Color. A name not found this way falls
         ' through to the hex parse.
@@ -314,6 +314,8 @@ Module MakeLight_9
         Else
             nPeriod = 27
         End If
+        ' The random start counter is drawn within the period.
+        nTick18_Period = Math.Min(model.Beacon_Period, 1000) * nPeriod
 
         ' Can't use real count-up timer for Beacon in "on" state: when valiables cleared (split other bgl files), the BGL interpolation fails
         listBGL.Add("    JUMP doBeacon" & vbCrLf & _

@@ -126,6 +126,8 @@ Module MakeLight_Att
                 Else
                     errors = "Unable to add animations to .mdl file"
                 End If
+            ElseIf iListColor < 0 Then
+                errors = "Unable to assemble the light code for .mdl file"
             End If
         End If
         Return errors
@@ -189,7 +191,7 @@ Module MakeLight_Att
                 End If
                 Files_Binary.CopyBytes(BitConverter.GetBytes(-1I), byTEXT, iOffset, 4)
                 Files_Binary.CopyBytes(BitConverter.GetBytes(0I), byTEXT, iOffset, 4)
-                Files_Binary.CopyBytes(BitConverter.GetBytes(10R), byTEXT, iOffset, 4)
+                Files_Binary.CopyBytes(BitConverter.GetBytes(10.0F), byTEXT, iOffset, 4)
 
                 '64 name
                 Files_Binary.CopyBytes(Files_Binary.GetBytesFromString_ASCII(sTexture & ".bmp"), byTEXT, iOffset, 64)
@@ -576,9 +578,9 @@ Module MakeLight_Att
                 ' listLOD gets one entry per pass, in the same order as the vertex sets.
                 listLOD.Add(nLOD)
                 fInc = 0
-                ' With an fSize of zero this test is 0 < 0 on entry and nLOD is never lowered, so
-                ' Size_Min is expected to be above zero.
-                Do While fInc < fSize * 0.1F
+                ' The size grows by at least a tenth, and always grows, so a Size_Min of zero still
+                ' lowers nLOD.
+                Do While fInc < fSize * 0.1F Or fInc = 0
                     nLOD -= 1
                     ' Once nLOD reaches 1 the size jumps to Size_Max, so the last set is always
                     ' written at Size_Max with LOD 1. The next decrement to 0 then ends the outer
@@ -1357,7 +1359,9 @@ Module MakeLight_Att
             Make_ANIB(bAttPt)
 
             Files_Binary.CopySection(byTRAN, byLight, 0, iOffset_New)
-            Files_Binary.CopySection(byANIP, byLight, 0, iOffset_New)
+            'empty ANIP, as for a new model
+            Files_Binary.CopyBytes(Files_Binary.GetBytesFromString_ASCII("ANIP"), byLight, 0, iOffset_New, 4)
+            Files_Binary.CopyBytes(BitConverter.GetBytes(0I), byLight, 0, iOffset_New, 4)
             Files_Binary.CopySection(byAMAP, byLight, 0, iOffset_New)
             Files_Binary.CopySection(bySCEN, byLight, 0, iOffset_New)
 

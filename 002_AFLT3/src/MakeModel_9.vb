@@ -53,6 +53,7 @@ Module MakeModel_9
             ' These are module-level buffers. GetSections refills the sections it finds, but ATTO
             ' is emptied here so variants from an earlier call do not carry over.
             ReDim byATTO(-1) ' Remove all added ATTO elements.
+            ReDim byGetTexture(-1) ' and the texture code made for an earlier model.
             listAttachpt_Colors.Clear()
 
             ' This stays -1 unless AddDayGlo adds a texture, and while it is -1 ScanBGLSection
@@ -305,7 +306,7 @@ Module MakeModel_9
                         If iTEXT_DayGlo >= 0 And BitConverter.ToInt16(byBGL, iCurrent + 4) = iTEXT_Base Then
                             bCurrentCondition = model.Type = 8
                             If bCurrentCondition Then
-                                iTexture = BitConverter.ToInt16(byBGL, iCurrent + 2)
+                                iMATL_Lens = BitConverter.ToInt16(byBGL, iCurrent + 2)
                                 ' For type 8 the whole instruction becomes opcode-2 words. The
                                 ' following 185 is reworked below because bCurrentCondition stays
                                 ' set.
@@ -313,6 +314,8 @@ Module MakeModel_9
                                     CopyBytes(BitConverter.GetBytes(CShort(2)), byBGL, 0, iCurrent, 2)
                                 Next
                             Else
+                                ' The lens material is read before the instruction is overwritten.
+                                iMATL_Lens = BitConverter.ToInt16(byBGL, iCurrent + 2)
                                 CopyBytes(BitConverter.GetBytes(CShort(138)), byBGL, 0, iCurrent, 2)
                                 listAdjust.Add(iCurrent)
                                 ' The target written here is a placeholder. AddBGLSection

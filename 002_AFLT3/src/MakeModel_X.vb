@@ -122,6 +122,7 @@ Module MakeModel_X
             CopySection(byTRAN, byMdl_Adjusted, 0, nHeaderEnd)
             CopySection(byAMAP, byMdl_Adjusted, 0, nHeaderEnd)
             CopySection(bySCEN, byMdl_Adjusted, 0, nHeaderEnd)
+            CopySection(byVISL, byMdl_Adjusted, 0, nHeaderEnd)
             CopySection(bySGAL, byMdl_Adjusted, 0, nHeaderEnd)
             CopySection(bySGVL, byMdl_Adjusted, 0, nHeaderEnd)
             CopySection(bySGJC, byMdl_Adjusted, 0, nHeaderEnd)
@@ -259,7 +260,7 @@ Module MakeModel_X
             nAMAP_Offset = nSCEN_Current
             ' AMAP entries are 8 bytes each, with the TRAN index at +4. The largest index plus one
             ' is the number of transforms already in use, so new transforms start after them.
-            While (nAMAP_Offset <= nSCEN_End)
+            While (nAMAP_Offset + 7 <= nSCEN_End)
                 If System.BitConverter.ToInt16(byAMAP, nAMAP_Offset + 4) > nOffsets_Max Then
                     nOffsets_Max = System.BitConverter.ToInt16(byAMAP, nAMAP_Offset + 4)
                 End If

@@ -457,6 +457,8 @@ Module MakeModels
             End If
         End If
 
+        ' A colour not in the list has no effect.
+        If sEffect = "" Then Return ""
         Return sEffect.Substring(0, sEffect.Length - 3)
     End Function
 

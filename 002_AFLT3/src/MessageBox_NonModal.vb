@@ -65,6 +65,7 @@ Public Class MessageBox_NonModal
         End If
         frmMessageBox = New MessageBox_NonModal
         If nCloseAfter > 0 Then
+            RemoveHandler tmrMessageBox.Tick, AddressOf CloseMessageBox
             AddHandler tmrMessageBox.Tick, AddressOf CloseMessageBox
             tmrMessageBox.Interval = nCloseAfter
             tmrMessageBox.Start()
@@ -82,6 +83,11 @@ Public Class MessageBox_NonModal
             frmMessageBox.Close()
             frmMessageBox = Nothing
         End If
+    End Sub
+
+    Private Sub MessageBox_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles MyBase.FormClosed
+        ' A box the user closes is no longer open.
+        If frmMessageBox Is Me Then frmMessageBox = Nothing
     End Sub
 
     Private Sub MessageBox_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load

@@ -22,7 +22,8 @@ Public Class MsgBox_List
 
     'Used to split the string.    
     Friend Sub MultiLineMsg(ByRef msg As String, ByVal titlebar As String, ByVal title As String)
-        list.Clear()
+        ' A list of its own, since the shared one may still be a caller's list from an earlier Open.
+        list = New List(Of String)
         Dim strSub As String
         ' Lines are split only on CrLf, so a lone LF stays inside its line.
         Dim aStr() As String = Split(msg, vbCrLf)
@@ -33,7 +34,7 @@ Public Class MsgBox_List
     End Sub
     'Used to split the string.    
     Friend Function MultiLineMsg(ByRef msg As String, ByVal titlebar As String, ByVal title As String, ByVal question As String, ByVal mbs As Integer) As MsgBoxResult
-        list.Clear()
+        list = New List(Of String)
         Dim strSub As String
         Dim aStr() As String = Split(msg, vbCrLf)
         For Each strSub In aStr
@@ -96,6 +97,7 @@ Public Class MsgBox_List
             'Need Modal here in order for the code to wait
             If bModal Then
                 frmMsgBox_List.ShowDialog()
+                frmMsgBox_List.Dispose()
             Else
                 frmMsgBox_List.Show()
             End If
@@ -341,7 +343,9 @@ Public Class MsgBox_List
             Else
                 ' Rows 2, 5, 8 and so on get the alternate background, unless they are selected.
                 If e.Index Mod 3 = 2 Then
-                    e.Graphics.FillRectangle(New SolidBrush(Utilities.ALT_BACK_COLOR), e.Bounds)
+                    Using brushAlt As New SolidBrush(Utilities.ALT_BACK_COLOR)
+                        e.Graphics.FillRectangle(brushAlt, e.Bounds)
+                    End Using
                     brush = System.Drawing.Brushes.Black
                 Else
                     e.Graphics.FillRectangle(SystemBrushes.Window, e.Bounds)

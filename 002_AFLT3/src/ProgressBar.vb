@@ -43,6 +43,7 @@ Public Class ProgressBar
             sPBInform_1 = sInform
             sPBOwner_1 = sOwner
             pbStyle_1 = pbStyle
+            RemoveHandler tmrPB_1.Tick, AddressOf Me.CreateProgressBar
             AddHandler tmrPB_1.Tick, AddressOf Me.CreateProgressBar
             ' With the delay, a CloseProgressBar within 500 ms disables the timer and no window is
             ' ever shown.
@@ -69,6 +70,7 @@ Public Class ProgressBar
             sPBInform_2 = sInform
             sPBOwner_2 = sOwner
             pbStyle_2 = pbStyle
+            RemoveHandler tmrPB_2.Tick, AddressOf Me.CreateProgressBar
             AddHandler tmrPB_2.Tick, AddressOf Me.CreateProgressBar
             If bDelay Then
                 tmrPB_2.Interval = 500  ' msec
@@ -162,6 +164,10 @@ Public Class ProgressBar
 
     Private Sub Form_Closing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         If sender Is Nothing Then CloseProgressBars()
+        ' A window closed by the user frees its slot.
+        If Me Is frmProgressBar_1 Then frmProgressBar_1 = Nothing
+        If Me Is frmProgressBar_2 Then frmProgressBar_2 = Nothing
+        listPB.Remove(Me)
     End Sub
 
 #Region " ProgressBar routines "
@@ -198,6 +204,7 @@ Public Class ProgressBar
         ' entry gives 120 px down and 200 px right.
         pb.Top = My.Forms.MainPanel.Top + (My.Forms.MainPanel.Size.Height \ 5) * listPB.Count
         pb.Left = My.Forms.MainPanel.Left + (My.Forms.MainPanel.Size.Width \ 5) * listPB.Count
+        listPB.Add(pb)
 
         pb.lblInform.Text = sInform
         pb.pbPB.Style = pbStyle

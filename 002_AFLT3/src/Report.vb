@@ -18,7 +18,8 @@ Public Class Report
         While sReport.StartsWith(vbNewLine)
             sReport = sReport.Substring(2)
         End While
-        'open report in a delayed manner
+        'open report in a delayed manner; a report still waiting is replaced by this one
+        If tmrReport IsNot Nothing Then tmrReport.Dispose()
         tmrReport = New Timer
         ' The timer opens the form from the message loop after ShowReport returns; OpenReport
         ' stops it at the first tick so it fires once.

@@ -3,7 +3,8 @@ Imports SO = AFLT_SimObjects_
 
 Public Class SimObjectsTests
 
-    Private Const AIRPORT As String = "<AFLT><Airport ident=""KTST"" lat=""47.5"" lon=""-122.3""><PCL Clicks=""0"" Trigger="""" Tune="""" AutoOff=""0""/><OperatingHours Opens=""360"" Closes=""1320""/></Airport>"
+    ' Declared as XML, with a comment among the airport's settings.
+    Private Const AIRPORT As String = "<?xml version=""1.0""?><AFLT><Airport ident=""KTST"" lat=""47.5"" lon=""-122.3""><PCL Clicks=""0"" Trigger="""" Tune="""" AutoOff=""0""/><!-- hours --><OperatingHours Opens=""360"" Closes=""1320""/></Airport>"
 
     ''' <summary>Points the SimConnect stand-in at a folder of this run; with bRunning its state file
     ''' says the simulator runs.</summary>
@@ -89,6 +90,7 @@ Public Class SimObjectsTests
         Dim box As SO.MessageBox_NonModal = Application.OpenForms.OfType(Of SO.MessageBox_NonModal).Single
         Assert.Equal("Waiting for the simulator...", box.lblMsg.Text)
         box.btnAbort.PerformClick()
+        Assert.False(New SO.MessageBox_NonModal().IsMsgBoxOpen)
         RunUntil(Function() f.IsDisposed)
     End Sub
 
