@@ -7,16 +7,12 @@
 set -e
 cd "$(dirname "$0")/.."
 dotnet build AFLT.slnx -v q -nologo
-# The printer: CUPS with its PDF printer as the default; prints land in $HOME/PDF. A file the
-# program opens by name goes through xdg-open, which shows text in xmore (x11-apps).
-if ! command -v cupsd >/dev/null || ! command -v xdg-open >/dev/null || ! command -v xmore >/dev/null; then
-    apt-get update && DEBIAN_FRONTEND=noninteractive apt-get install -y cups printer-driver-cups-pdf xdg-utils x11-apps file
+# The printer (scripts/printer.sh). A file the program opens by name goes through xdg-open,
+# which shows text in xmore (x11-apps).
+sh scripts/printer.sh
+if ! command -v xdg-open >/dev/null || ! command -v xmore >/dev/null; then
+    apt-get update && DEBIAN_FRONTEND=noninteractive apt-get install -y xdg-utils x11-apps file
 fi
-# lpstat -r exits 0 either way; its answer tells. The scheduler takes a while on its first start.
-LC_ALL=C lpstat -r | grep -q "is running" || cupsd
-until LC_ALL=C lpstat -r | grep -q "is running"; do sleep 1; done
-lpstat -p PDF >/dev/null 2>&1 || lpadmin -p PDF -v cups-pdf:/ -E -P /usr/share/ppd/cups-pdf/CUPS-PDF_opt.ppd
-lpoptions -d PDF >/dev/null
 mkdir -p "$HOME/.local/share/applications"
 printf '[Desktop Entry]\nType=Application\nName=xmore\nExec=xmore %%f\nMimeType=text/plain;\n' > "$HOME/.local/share/applications/xmore.desktop"
 xdg-mime default xmore.desktop text/plain

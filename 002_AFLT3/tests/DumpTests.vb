@@ -49,6 +49,13 @@ Public Class DumpTests
         RunUntil(Function() Application.OpenForms.OfType(Of MsgBox_List).Any)
         Dim szShown As Drawing.Size = Application.OpenForms.OfType(Of MsgBox_List).Single.Size
         Assert.Equal(szKept, szShown)
+        ' A message shown after a list leaves that list alone.
+        Application.OpenForms.OfType(Of MsgBox_List).Single.Close()
+        Dim listShown As New List(Of String) From {"one", "two"}
+        WhenShown(Of MsgBox_List)(Sub(l) l.btn1.PerformClick())
+        Call New MsgBox_List().Open(listShown, "shown", "shown")
+        Call New MsgBox_List().MultiLineMsg("c", "", "next")
+        Assert.Equal({"one", "two"}, listShown)
     End Sub
 
     <Fact>

@@ -23,7 +23,11 @@ Public Class LibraryTests
     Public Shared Sub Library_Body()
         Dim f As MainPanel = MakeArrayTests.StartWithLibrary()
         Assert.True(Directory.Exists("Lib/Lights") And Directory.Exists("Lib/INI") And Directory.Exists("Lib/Arrays"))
-        f.tbSimObjects_ID.Text = "KSEA"
+        ' Typed key by key, in lower case.
+        For Each sKey As String In {"k", "s", "e", "a"}
+            f.tbSimObjects_ID.SelectedText = sKey
+        Next
+        Assert.Equal("KSEA", f.tbSimObjects_ID.Text)
         f.cbPCL_Trigger.SelectedItem = "COMM Frequency"
         TypeInto(f.tbPCL_Value, "122.8")
         TypeInto(f.tbPCL_AutoOff, "15")
@@ -50,6 +54,10 @@ Public Class LibraryTests
         f.btnElement_Edit.PerformClick()
         Assert.True(File.Exists("Lib/INI/Taxi Edge.ini") And File.Exists("Lib/Lights/Taxi Edge.mdl"))
         Assert.False(File.Exists("Lib/INI/Edge.ini"))
+        ' The renamed element keeps its settings and GUID.
+        Assert.Equal("Taxi Edge", f.cbElement.Text)
+        Assert.Equal("Green", f.cbColor_Front.Text)
+        Assert.Contains("Guid to Call=" & f.tbGuid.Text, File.ReadAllText("Lib/INI/Taxi Edge.ini"))
         f.Close()
         Assert.Contains("Lib", File.ReadAllText("AFLT.ini"))
         Assert.Contains("COMM Frequency", File.ReadAllText("Lib/Library.ini"))
