@@ -257,6 +257,10 @@ Partial Public Class MainPanel
         Dim sName As String
         '----------------------------------------------------------------
 
+        ' A path being typed into the box is taken when the box is left (Enter leaves it too), not
+        ' key by key; a path picked from the list is taken at once.
+        If sender Is cbPath_Library AndAlso cbPath_Library.Focused AndAlso cbPath_Library.FindStringExact(cbPath_Library.Text) < 0 Then Exit Sub
+
         ' Select saves before its dialog, since the box and the path change together after it.
         If (sPath_LibraryFolder <> "") And (sender Is btnSelect_Library Or sPath_LibraryFolder.Equals(cbPath_Library.Text) = False) Then
             SaveGuidsUsed()
@@ -419,9 +423,8 @@ Partial Public Class MainPanel
             End If
         Else
             ' Clearing cbPath_Library.Text below raises TextChanged and runs this handler again
-            ' with an empty path. This guard keeps that second pass silent, and leaves a path that
-            ' is still being typed into the box.
-            If sPath_LibraryFolder <> "" And Not cbPath_Library.Focused Then
+            ' with an empty path. This guard keeps that second pass silent.
+            If sPath_LibraryFolder <> "" Then
                 sINI_Lib = sPath_LibraryFolder
                 sPath_LibraryFolder = "" : cbPath_Library.Text = "" : cbPath_Library.SelectedIndex = -1
                 ' Mono keeps the text last matched to a list item and raises TextChanged only when it
@@ -432,6 +435,10 @@ Partial Public Class MainPanel
         End If
 
         EnableControls()
+    End Sub
+
+    Private Sub cbPath_Library_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles cbPath_Library.LostFocus
+        If Not cbPath_Library.Text.Equals(sPath_LibraryFolder) Then GetFolder_Library(Nothing, e)
     End Sub
 
     Private Sub tbSimobjects_ID_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles tbSimObjects_ID.TextChanged

@@ -130,6 +130,20 @@ Public Class LibraryTests
             Assert.Equal("KB", f.tbSimObjects_ID.Text)
         Next
         Assert.Equal(2, Messages.Count)
+        ' A path typed key by key is taken when the box is left.
+        For Each sSub As String In {"Lights", "INI", "Arrays"}
+            Directory.CreateDirectory("OtherLib/" & sSub)
+        Next
+        File.WriteAllText("OtherLib/Library.ini", "P3D ID=KC")
+        f.Activate() : f.cbPath_Library.Focus()
+        f.cbPath_Library.Text = ""
+        For Each c As Char In Path.GetFullPath("OtherLib")
+            f.cbPath_Library.Text &= c
+        Next
+        Assert.Equal("KB", f.tbSimObjects_ID.Text)
+        f.tbSimObjects_ID.Focus()
+        Assert.Equal("KC", f.tbSimObjects_ID.Text)
+        Assert.Equal(2, Messages.Count)
     End Sub
 
     <Fact>
