@@ -176,6 +176,10 @@ Public Class LibraryTests
         TypeInto(f.tbLOD_Size_Min, "4")
         f.btnGo.PerformClick()
         Assert.Contains("LOD-Variable Size - Min (m.)=4", File.ReadAllLines("Lib/INI/Rotating.ini"))
+        ' A range saved in the old unit (above 100) is converted, saved after the size as the
+        ' writer orders them.
+        File.WriteAllLines("Lib/INI/Old.ini", {"Type=Omni", "LOD-Variable Size - Max (m.)=2", "LOD-Variable Range (nm.)=3340"})
+        Assert.Equal(2.0F, Common.INI2Model("Old", FSVersion.FSVER_FSX).Range_NM)
         ' An element attached to scenery is left out of the FSX list.
         f.btnMakeLibrary.PerformClick()
         Dim ml As MakeLibrary = Application.OpenForms.OfType(Of MakeLibrary).Single

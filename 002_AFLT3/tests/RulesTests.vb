@@ -14,6 +14,8 @@ Public Class RulesTests
         Dim c As Common.Color = New Common.Color("Blue|0000FF|0|1|0|1|fx_AFLT_Blue").DeepCopy()
         Assert.Equal("fx_AFLT_Blue", c.Effect)
         Assert.Equal(Common.TYPE_STRING_STROBE_UNI, Common.A_TYPE_STRING(Common.TYPE_FLAG_STROBE_UNI))
+        ' A colour missing from the list has no effect.
+        Assert.Equal("", MakeModels.GetEffect(New Common.Model, "NoSuchColour"))
     End Sub
 
     <Fact>
@@ -56,6 +58,31 @@ Public Class RulesTests
         Next
         Utilities.LoadListView(lv, {"Light", "Colour"}, listRows, nWidths, bNumeric)
         Assert.EndsWith("...", lv.Items(4).SubItems(1).Text)
+    End Sub
+
+    <Fact>
+    Public Sub Shared_Windows_Open_Once_And_Free_Their_Slots()
+        RunInProgram(GetType(RulesTests), NameOf(Windows_Body))
+    End Sub
+
+    Public Shared Sub Windows_Body()
+        ' A report asked for twice before it shows opens once, with the later text.
+        Report.ShowReport("first", "Title", "Report")
+        Report.ShowReport("second", "Title", "Report")
+        RunUntil(Function() Application.OpenForms.OfType(Of Report).Any)
+        Dim tEnd As Date = Now.AddMilliseconds(300)
+        Do While Now < tEnd
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop
+        Assert.Equal("second", Application.OpenForms.OfType(Of Report).Single.tbReport.Text)
+        ' A progress window the user closes frees its slot.
+        Dim pb As New ProgressBar
+        pb.NewProgressBar_1(10, "first", "test", ProgressBarStyle.Continuous, False)
+        RunUntil(Function() Application.OpenForms.OfType(Of ProgressBar).Any)
+        Application.OpenForms.OfType(Of ProgressBar).Single.Close()
+        pb.UpdateProgressBar_1(10, 5, "second")
+        Assert.False(pb.IsProgressBarOpen_1)
     End Sub
 
     <Fact>

@@ -51,6 +51,29 @@ Public Class SimObjectsTests
         f.Close()
     End Sub
 
+    <Fact>
+    Public Sub Beacons_Flash_One_After_Another()
+        RunInProgram(GetType(SimObjectsTests), NameOf(Beacons_Body))
+    End Sub
+
+    Public Shared Sub Beacons_Body()
+        StandInSimulator(True)
+        Directory.CreateDirectory("XML")
+        Dim sBeacon As String = "<SimObject Name=""KTST_B{0}""><Placement Lat=""47.5"" Lon=""-122.3"" Alt=""100"" AGL=""False"" Hdg=""0""/>" &
+            "<Model SimTitle=""KTST_Beacon"" Type=""BEACON""><Flash Duration_Seq=""4"" Flashes=""0"" Duration_Flash=""100"" SeqNum=""{0}""/></Model></SimObject>"
+        File.WriteAllText("XML/KTST.xml", AIRPORT & String.Format(sBeacon, 1) & String.Format(sBeacon, 2) & "</AFLT>")
+        Dim f As New SO.MainPanel
+        f.Show()
+        Dim asSets() As String = {}
+        RunUntil(Function()
+                     If File.Exists("sim/simconnect.log") Then asSets = File.ReadAllLines("sim/simconnect.log").Where(Function(s) s.StartsWith("Set")).ToArray
+                     Return asSets.Length >= 2
+                 End Function)
+        ' One beacon's flash ends before the next one's begins.
+        Assert.Equal(asSets(0).Substring(0, asSets(0).LastIndexOf(" ") + 1) & "0", asSets(1))
+        f.Close()
+    End Sub
+
     ''' <summary>Starts the program on an XML folder whose one file is not AFLT; it is reported. An
     ''' error box that comes back after every answer ends the run.</summary>
     Private Shared Function Start_On_A_File_Not_AFLT(ByVal bRunning As Boolean) As SO.MainPanel
