@@ -1,4 +1,4 @@
-﻿Imports LockheedMartin.Prepar3D.SimConnect
+Imports LockheedMartin.Prepar3D.SimConnect
 
 Module Control
 

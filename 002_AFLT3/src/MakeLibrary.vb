@@ -1134,8 +1134,8 @@ Public Class MakeLibrary
                     End If
                 Next
                 ' Placement attributes are read only once a GUID was found, and callers drop
-                ' results whose Guid is Nothing. Lat and Lon use TryParse with the current culture
-                ' and become 0 when the text does not parse.
+                ' results whose Guid is Nothing. Lat and Lon are read with "." as the decimal point,
+                ' as the XML writes them, and become 0 when the text does not parse.
                 If Not ldResult.Guid Is Nothing Then
                     For Each xmlAttrib As XmlAttribute In element.Attributes
                         If xmlAttrib.Name.Equals("lat", StringComparison.OrdinalIgnoreCase) Then

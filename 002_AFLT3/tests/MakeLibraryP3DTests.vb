@@ -6,8 +6,9 @@ Public Class MakeLibraryP3DTests
     Private Shared ReadOnly aTypes() As String = {"Omni", "Split", "Approach", "PAPI-Left", "VASI", "Wigwag", "Strobe", "Beacon", "Beacon_S"}
 
     ''' <summary>A library "KTST" with an element of each light type, an airport XML placing each
-    ''' one (with the Airport element when bAirport), and Make Library for P3Dv4 run on it.</summary>
-    Private Shared Function Make_P3D_Library(ByVal bAirport As Boolean, Optional ByVal WriteArray As Action(Of String) = Nothing) As String
+    ''' one (with the Airport element when bAirport), and Make Library for P3Dv4 run on it, with
+    ''' LOD-Variable Size when bLOD.</summary>
+    Private Shared Function Make_P3D_Library(ByVal bAirport As Boolean, Optional ByVal WriteArray As Action(Of String) = Nothing, Optional ByVal bLOD As Boolean = False) As String
         Dim f As MainPanel = MakeArrayTests.StartWithLibrary()
         f.tbSimObjects_ID.Text = "KTST"
         Dim sXml As String = "<?xml version=""1.0""?>" & vbCrLf & "<FSData version=""9.0"">" & vbCrLf
@@ -26,6 +27,7 @@ Public Class MakeLibraryP3DTests
         ml.tbBaseFileName.Text = "AFLT_Lib"
         ml.tbPath_XML.Text = Path.GetFullPath("KTST.xml")
         Assert.Equal(aTypes.Length, ml.lbModels_FSX.CheckedItems.Count)
+        If bLOD Then ml.rbSource_Alt.PerformClick()
         AnswerDelay = 400
         ml.btnGo.PerformClick()
         RunUntil(Function() Application.OpenForms.OfType(Of MessageBox_NonModal).Any)
@@ -80,6 +82,19 @@ Public Class MakeLibraryP3DTests
         doc.Load(Directory.GetFiles(sAddOn & "/XML", "KTST (KTST (*)).xml").Single)
         Assert.Equal(47.7, Double.Parse(doc.SelectSingleNode("/AFLT/Airport/@lat").Value), 6)
         Assert.Equal(aTypes.Length + 2, doc.SelectNodes("/AFLT/SimObject").Count)
+    End Sub
+
+    <Fact>
+    Public Sub LOD_Variable_Size_Leaves_Plain_Lights_To_The_Scenery()
+        RunInProgram(GetType(MakeLibraryP3DTests), NameOf(LOD_Body))
+    End Sub
+
+    Public Shared Sub LOD_Body()
+        ' Sizes vary from a minimum size of 0; the Omni, always on, is no SimObject.
+        Dim sAddOn As String = Make_P3D_Library(True, Nothing, True)
+        Dim doc As New XmlDocument
+        doc.Load(Directory.GetFiles(sAddOn & "/XML", "KTST (KTST (*)).xml").Single)
+        Assert.Equal(aTypes.Length - 1, doc.SelectNodes("/AFLT/SimObject").Count)
     End Sub
 
 End Class

@@ -90,4 +90,17 @@ Public Class MakeLibraryTests
         Assert.DoesNotContain("Glide", File.ReadAllText("Lib/AFLT_Lib_FS9.xml"))
     End Sub
 
+    <Fact>
+    Public Sub Light_Code_That_Does_Not_Assemble_Is_Reported()
+        RunInProgram(GetType(MakeLibraryTests), NameOf(Assemble_Body))
+    End Sub
+
+    Public Shared Sub Assemble_Body()
+        Dim ml As MakeLibrary = OpenMakeLibrary("FSX")
+        ' The assembler refuses the light code that an FSX model's lights are made of.
+        Environment.SetEnvironmentVariable("BGLC_9_ERROR", "VAR_BASE_32 0")
+        ml.btnGo.PerformClick()
+        Assert.Contains(Messages, Function(s) s.StartsWith("Unable to create 3D model") AndAlso s.Contains("Unable to assemble the light code for .mdl file"))
+    End Sub
+
 End Class
