@@ -80,15 +80,27 @@ Public Class LibraryTests
         f2.Close()
     End Sub
 
-    ''' <summary>Answers the next folder dialog with sFolder, or cancels it when sFolder is Nothing.</summary>
-    Private Shared Sub PickFolder(ByVal sFolder As String)
+    ''' <summary>Answers the next folder or file dialogs with asPicks in turn, cancelling where a
+    ''' pick is Nothing.</summary>
+    Friend Shared Sub PickFolder(ByVal ParamArray asPicks() As String)
+        Dim nPick As Integer = 0
         Dim tmr As New Timer With {.Interval = 50}
         AddHandler tmr.Tick, Sub()
-                                 Dim d As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) x.GetType.Name = "DialogForm" AndAlso x.Visible)
+                                 Dim d As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) x.GetType.Name = "DialogForm" AndAlso x.Visible AndAlso x.Tag Is Nothing)
                                  If d IsNot Nothing Then
-                                     tmr.Stop()
+                                     d.Tag = nPick
+                                     Dim sFolder As String = asPicks(nPick)
+                                     nPick += 1
+                                     If nPick = asPicks.Length Then tmr.Stop()
                                      Dim owner As Object = d.GetType.GetField("owner", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(d)
-                                     If sFolder IsNot Nothing Then GetType(FolderBrowserDialog).GetField("selectedPath", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(owner, sFolder)
+                                     If sFolder IsNot Nothing AndAlso TypeOf owner Is FileDialog Then
+                                         ' Typed into the name box, then Open.
+                                         CType(GetType(FileDialog).GetField("fileNameComboBox", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(owner), ComboBox).Text = sFolder
+                                         GetType(FileDialog).GetMethod("OnClickOpenSaveButton", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(owner, {owner, EventArgs.Empty})
+                                         Return
+                                     ElseIf sFolder IsNot Nothing Then
+                                         GetType(FolderBrowserDialog).GetField("selectedPath", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(owner, sFolder)
+                                     End If
                                      d.DialogResult = If(sFolder Is Nothing, DialogResult.Cancel, DialogResult.OK)
                                  End If
                              End Sub
@@ -112,7 +124,7 @@ Public Class LibraryTests
         Assert.Contains("yBias_Wigwag=26", File.ReadAllLines("Lib/Library.ini"))
         ' Select, then Cancel, keeps what was typed.
         f.tbSimObjects_ID.Text = "KB"
-        PickFolder(Nothing)
+        PickFolder(New String() {Nothing})
         f.btnSelect_Library.PerformClick()
         Assert.Equal("KB", f.tbSimObjects_ID.Text)
         ' Each library picked from the list loads.

@@ -51,6 +51,24 @@ Public Class MakeArrayTests
     End Sub
 
     <Fact>
+    Public Sub A_Missing_Compiler_Is_Asked_For_Until_Cancelled()
+        RunInProgram(GetType(MakeArrayTests), NameOf(Missing_Compiler_Body))
+    End Sub
+
+    Public Shared Sub Missing_Compiler_Body()
+        Dim f As MainPanel = StartWithLibrary()
+        ' The FSX compiler is gone; a wrong file is picked for it, then the question cancelled.
+        File.Delete(FSVersion.sPath_BGLComp(FSVersion.FSVER_FSX).Replace("\", "/"))
+        File.Delete(SimRoot & "/FSX/Addon Scenery/Field/scenery/Field.bgl")
+        LibraryTests.PickFolder(Path.GetFullPath("AFLT3.exe"), Nothing)
+        MakeArrayFrom(f, {"<47.5|-122.25|100F|90", "Omni|0|10|0|Blue", "/>"})
+        Assert.StartsWith("Please locate BGLComp.exe for FSX", Messages(0))
+        Assert.Equal("That is not the FSX compiler.", Messages(1))
+        Assert.False(File.Exists(SimRoot & "/FSX/Addon Scenery/Field/scenery/Field.bgl"))
+        f.Close()
+    End Sub
+
+    <Fact>
     Public Sub Bad_Latitude_Is_Reported_And_Nothing_Compiled()
         RunInProgram(GetType(MakeArrayTests), NameOf(Bad_Latitude_Body))
     End Sub
