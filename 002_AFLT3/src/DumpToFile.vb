@@ -421,7 +421,6 @@ Public Class DumpToFile
             End If
 
         Else
-            Dim nRowHeight As Integer = CInt(font_PrintPage_Item.GetHeight(e.Graphics))
             ' Rows per page come from the page height less 100 and the titles above them, in rows as
             ' drawn. For example, 1100 high with 16-unit rows and no title gives 975 / 16, rounded to 61.
             Do While i_PrintPage <= list.Count - 1 And nJ < CInt((e.PageBounds.Height - 100 - yPos) / nRowHeight_PrintPage)

@@ -304,9 +304,11 @@ Module MakeModel_9
 
                     Case 184
                         If iTEXT_DayGlo >= 0 And BitConverter.ToInt16(byBGL, iCurrent + 4) = iTEXT_Base Then
+                            ' The lens material is read before the instruction is overwritten.
+                            iMATL_Lens = BitConverter.ToInt16(byBGL, iCurrent + 2)
                             bCurrentCondition = model.Type = 8
                             If bCurrentCondition Then
-                                iMATL_Lens = BitConverter.ToInt16(byBGL, iCurrent + 2)
+                                iTexture = BitConverter.ToInt16(byBGL, iCurrent + 2)
                                 ' For type 8 the whole instruction becomes opcode-2 words. The
                                 ' following 185 is reworked below because bCurrentCondition stays
                                 ' set.
@@ -314,8 +316,6 @@ Module MakeModel_9
                                     CopyBytes(BitConverter.GetBytes(CShort(2)), byBGL, 0, iCurrent, 2)
                                 Next
                             Else
-                                ' The lens material is read before the instruction is overwritten.
-                                iMATL_Lens = BitConverter.ToInt16(byBGL, iCurrent + 2)
                                 CopyBytes(BitConverter.GetBytes(CShort(138)), byBGL, 0, iCurrent, 2)
                                 listAdjust.Add(iCurrent)
                                 ' The target written here is a placeholder. AddBGLSection

@@ -71,10 +71,7 @@ Public Class RulesTests
         Report.ShowReport("second", "Title", "Report")
         RunUntil(Function() Application.OpenForms.OfType(Of Report).Any)
         Dim tEnd As Date = Now.AddMilliseconds(300)
-        Do While Now < tEnd
-            Application.DoEvents()
-            Threading.Thread.Sleep(10)
-        Loop
+        RunUntil(Function() Now > tEnd)
         Assert.Equal("second", Application.OpenForms.OfType(Of Report).Single.tbReport.Text)
         ' A progress window the user closes frees its slot.
         Dim pb As New ProgressBar
