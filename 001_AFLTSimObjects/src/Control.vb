@@ -22,8 +22,8 @@ Module Control
             '** omni-directional lights **
             If (nTicks_20ms And 31) = 8 Then
                 For i As Integer = iSimObjects_Omni_Start To iSimObjects_Omni_End
-                    ' Entries whose ID converts to zero are skipped; every group uses this test.
-                    If CULng(listSimObjects(i).ID) <= 0 Then : Continue For : End If
+                    ' Entries whose ID is still 0 (not yet assigned) are skipped; every group uses this test.
+                    If listSimObjects(i).ID = 0 Then : Continue For : End If
                     index_AP = listSimObjects(i).Index_AP
 
                     If Not listAirports(index_AP).Active Then : Continue For : End If
@@ -45,7 +45,7 @@ Module Control
             '** VASI/PAPI type indicators **
             If (nTicks_20ms And 31) = 16 Then
                 For i As Integer = iSimObjects_Split_Start To iSimObjects_Split_End
-                    If CULng(listSimObjects(i).ID) <= 0 Then : Continue For : End If
+                    If listSimObjects(i).ID = 0 Then : Continue For : End If
                     index_AP = listSimObjects(i).Index_AP
 
                     ' Split lights send 1 inside the spread, 2 outside it and 0 when switched off.
@@ -68,7 +68,7 @@ Module Control
 
             If (nTicks_20ms And 31) = 24 Then
                 For i As Integer = iSimObjects_Approach_Start To iSimObjects_Approach_End
-                    If CULng(listSimObjects(i).ID) <= 0 Then : Continue For : End If
+                    If listSimObjects(i).ID = 0 Then : Continue For : End If
                     index_AP = listSimObjects(i).Index_AP
 
                     If (Not (listSimObjects(i).PCL AndAlso fTOD = 1 AndAlso nVisibility_M >= MIN_VISIBILITY) AndAlso listAirports(index_AP).Open) OrElse listAirports(index_AP).PCL_On >= 0 Then
@@ -90,7 +90,7 @@ Module Control
             '** PAPI-type lights **
             If (nTicks_20ms And 3) = 0 Then
                 For i As Integer = iSimObjects_PAPI_Start To iSimObjects_PAPI_End
-                    If CULng(listSimObjects(i).ID) <= 0 Then : Continue For : End If
+                    If listSimObjects(i).ID = 0 Then : Continue For : End If
                     index_AP = listSimObjects(i).Index_AP
 
                     If (Not (listSimObjects(i).PCL AndAlso fTOD = 1 AndAlso nVisibility_M >= MIN_VISIBILITY) AndAlso listAirports(index_AP).Open) OrElse listAirports(index_AP).PCL_On >= 0 Then
@@ -113,9 +113,9 @@ Module Control
             '** wigwag lights **
             If (nTicks_20ms Mod 25) = 0 Then
                 ' Gives 1 at tick 0, 2 at tick 25 and 1 again at tick 50, a swap every 25 ticks.
-                fWigwag = Fix((nTicks_20ms Mod 50) \ 25) + 1
+                fWigwag = (nTicks_20ms Mod 50) \ 25 + 1
                 For i As Integer = iSimObjects_Wigwag_Start To iSimObjects_Wigwag_End
-                    If CULng(listSimObjects(i).ID) <= 0 Then : Continue For : End If
+                    If listSimObjects(i).ID = 0 Then : Continue For : End If
                     index_AP = listSimObjects(i).Index_AP
 
                     If (Not (listSimObjects(i).PCL AndAlso fTOD = 1 AndAlso nVisibility_M >= MIN_VISIBILITY) AndAlso listAirports(index_AP).Open) OrElse listAirports(index_AP).PCL_On >= 0 Then
@@ -140,7 +140,7 @@ Module Control
             ' (bits 23, 0 and 1).
             fStrobes = (fStrobes And &HFFFFFF) Or (fStrobes And &H3000000) >> 24
             For i As Integer = iSimObjects_Strobe_Start To iSimObjects_Strobe_End
-                If CULng(listSimObjects(i).ID) <= 0 Then : Continue For : End If
+                If listSimObjects(i).ID = 0 Then : Continue For : End If
                 index_AP = listSimObjects(i).Index_AP
 
                 If (Not (listSimObjects(i).PCL AndAlso fTOD = 1 AndAlso nVisibility_M >= MIN_VISIBILITY) AndAlso listAirports(index_AP).Open) OrElse listAirports(index_AP).PCL_On >= 0 Then
@@ -161,7 +161,7 @@ Module Control
 
             '** flashing beacons **
             For i As Integer = iSimObjects_Beacon_Start To iSimObjects_Beacon_End
-                If CULng(listSimObjects(i).ID) <= 0 Then : Continue For : End If
+                If listSimObjects(i).ID = 0 Then : Continue For : End If
 
                 ' Beacons ignore airport state and PCL. If a flash duration is set and either fTOD
                 ' is not 1 or Flashes is 0, the value is 2 for Duration_Flash\20 ticks (200 gives
@@ -199,7 +199,7 @@ Module Control
         Dim delta_lat As Double
         Dim delta_lon As Double
         Dim delta_alt_f As Single
-        Dim dist_m As Double
+        Dim dist_f As Double
         Dim angle As Double
         Dim diff As Double
 
@@ -211,9 +211,9 @@ Module Control
         delta_alt_f = nEyepoint_Alt_F - simobject.Alt_F
         '*** horizontal distance
         If simobject.Spread_V > 0 Then
-            dist_m = Math.Sqrt(delta_lat * delta_lat + delta_lon * delta_lon) * 20890067.59995093
+            dist_f = Math.Sqrt(delta_lat * delta_lat + delta_lon * delta_lon) * 20890067.59995093
             '*** check vertical spread
-            If simobject.Spread_V > 0 AndAlso delta_alt_f / dist_m > simobject.Spread_V Then
+            If simobject.Spread_V > 0 AndAlso delta_alt_f / dist_f > simobject.Spread_V Then
                 SeparationPlanes = False
                 Exit Function
             End If
@@ -256,19 +256,19 @@ Module Control
         Dim delta_lat As Double
         Dim delta_lon As Double
         Dim delta_alt_f As Single
-        Dim dist_m As Double
+        Dim dist_f As Double
         Dim tan As Double
 
         '*** determine distance to SimObject
-        '*** diffs in degrees
+        '*** diffs in radians
         delta_lat = nEyepoint_Lat - simobject.Lat
         delta_lon = (nEyepoint_Lon - simobject.Lon) * nCos_Eyepoint_Lat
         delta_alt_f = nEyepoint_Alt_F - simobject.Alt_F
         '*** convert diffs to feet
-        dist_m = Math.Sqrt(delta_lat * delta_lat + delta_lon * delta_lon) * 20890067.59995093
+        dist_f = Math.Sqrt(delta_lat * delta_lat + delta_lon * delta_lon) * 20890067.59995093
         '*** calculate tangent
-        If dist_m = 0.0# Then : Return 0 : End If
-        tan = delta_alt_f / dist_m
+        If dist_f = 0.0# Then : Return 0 : End If
+        tan = delta_alt_f / dist_f
         If simobject.Spread_V = 0.0F OrElse tan < simobject.Spread_V Then
             ' GSType is matched case-insensitively.
             Select Case simobject.GSType.ToUpper

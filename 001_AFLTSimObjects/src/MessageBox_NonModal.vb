@@ -78,7 +78,6 @@ Partial Class MessageBox_NonModal
         End If
 
         CloseBox()
-        Return
     End Sub
 
     Private Sub OpenBox(sMsg As String, nCloseAfter As Integer, bAbortBtn As Boolean)
@@ -109,8 +108,6 @@ Partial Class MessageBox_NonModal
         frmMessageBox.Dispose()
         ' Cleared so IsMsgBoxOpen returns False.
         frmMessageBox = Nothing
-
-        Return
     End Sub
 
     Private Sub MessageBox_Load(sender As Object, e As EventArgs) Handles Me.Load

@@ -13,13 +13,13 @@ Module XML
         Dim simObj As Common.SimObject
         Dim blnLatKnown, blnLonKnown As Boolean
         Dim i, j As Integer
-        Dim oSimObjects As New List(Of Common.SimObject)      ' Build lists of Sim Objects by Sim Object Type
-        Dim rSimObjects As New List(Of Common.SimObject)
-        Dim wSimObjects As New List(Of Common.SimObject)
-        Dim gSimObjects As New List(Of Common.SimObject)
-        Dim cSimObjects As New List(Of Common.SimObject)
-        Dim lSimObjects As New List(Of Common.SimObject)
-        Dim fSimObjects As New List(Of Common.SimObject)
+        Dim approachSimObjects As New List(Of Common.SimObject)      ' Build lists of Sim Objects by Sim Object Type
+        Dim strobeSimObjects As New List(Of Common.SimObject)
+        Dim splitSimObjects As New List(Of Common.SimObject)
+        Dim papiSimObjects As New List(Of Common.SimObject)
+        Dim wigwagSimObjects As New List(Of Common.SimObject)
+        Dim omniSimObjects As New List(Of Common.SimObject)
+        Dim beaconSimObjects As New List(Of Common.SimObject)
         Common.listSimObjects.Clear()
 
         ' Subfolders are not searched.
@@ -94,11 +94,11 @@ Module XML
                                             airport.PCL_Clicks = Integer.Parse(xmlAttribute.Value)
                                         ElseIf xmlAttribute.Name.Equals("Trigger", System.StringComparison.OrdinalIgnoreCase) Then
                                             airport.PCL_Trigger = xmlAttribute.Value
-                                        ELseIf xmlAttribute.Name.Equals("Tune", System.StringComparison.OrdinalIgnoreCase) Then
+                                        ElseIf xmlAttribute.Name.Equals("Tune", System.StringComparison.OrdinalIgnoreCase) Then
                                             ' String append, not arithmetic: "1228" becomes
                                             ' "1228000".
                                             airport.PCL_Tune = xmlAttribute.Value & "000"
-                                        ELseIf xmlAttribute.Name.Equals("AutoOff", System.StringComparison.OrdinalIgnoreCase) Then
+                                        ElseIf xmlAttribute.Name.Equals("AutoOff", System.StringComparison.OrdinalIgnoreCase) Then
                                             airport.PCL_AutoOff = Integer.Parse(xmlAttribute.Value)
                                         End If
                                     Next xmlAttribute
@@ -252,13 +252,13 @@ Module XML
                                 ' listed below.
                                 If (simObj.Title <> "") And (simObj.Type <> -1) Then
                                     Select Case simObj.Type
-                                        Case Common.SimObjects.Omni : lSimObjects.Add(simObj)
-                                        Case Common.SimObjects.Split : wSimObjects.Add(simObj)
-                                        Case Common.SimObjects.Approach : oSimObjects.Add(simObj)
-                                        Case Common.SimObjects.Strobe : rSimObjects.Add(simObj)
-                                        Case Common.SimObjects.PAPI, Common.SimObjects.VASI : gSimObjects.Add(simObj)
-                                        Case Common.SimObjects.Wigwag : cSimObjects.Add(simObj)
-                                        Case Common.SimObjects.Beacon, Common.SimObjects.Group_1 : fSimObjects.Add(simObj)
+                                        Case Common.SimObjects.Omni : omniSimObjects.Add(simObj)
+                                        Case Common.SimObjects.Split : splitSimObjects.Add(simObj)
+                                        Case Common.SimObjects.Approach : approachSimObjects.Add(simObj)
+                                        Case Common.SimObjects.Strobe : strobeSimObjects.Add(simObj)
+                                        Case Common.SimObjects.PAPI, Common.SimObjects.VASI : papiSimObjects.Add(simObj)
+                                        Case Common.SimObjects.Wigwag : wigwagSimObjects.Add(simObj)
+                                        Case Common.SimObjects.Beacon, Common.SimObjects.Group_1 : beaconSimObjects.Add(simObj)
                                     End Select
                                 End If
                             Next simObjectNode    ' Sim Object loop
@@ -268,25 +268,25 @@ Module XML
                             ' Start to End runs zero times.
                             Common.listSimObjects.Clear()
                             Common.iSimObjects_Split_Start = 0
-                            Common.listSimObjects.AddRange(wSimObjects)
+                            Common.listSimObjects.AddRange(splitSimObjects)
                             Common.iSimObjects_Split_End = Common.listSimObjects.Count - 1
                             Common.iSimObjects_Approach_Start = Common.listSimObjects.Count
-                            Common.listSimObjects.AddRange(oSimObjects)
+                            Common.listSimObjects.AddRange(approachSimObjects)
                             Common.iSimObjects_Approach_End = Common.listSimObjects.Count - 1
                             Common.iSimObjects_Strobe_Start = Common.listSimObjects.Count
-                            Common.listSimObjects.AddRange(rSimObjects)
+                            Common.listSimObjects.AddRange(strobeSimObjects)
                             Common.iSimObjects_Strobe_End = Common.listSimObjects.Count - 1
                             Common.iSimObjects_PAPI_Start = Common.listSimObjects.Count
-                            Common.listSimObjects.AddRange(gSimObjects)
+                            Common.listSimObjects.AddRange(papiSimObjects)
                             Common.iSimObjects_PAPI_End = Common.listSimObjects.Count - 1
                             Common.iSimObjects_Wigwag_Start = Common.listSimObjects.Count
-                            Common.listSimObjects.AddRange(cSimObjects)
+                            Common.listSimObjects.AddRange(wigwagSimObjects)
                             Common.iSimObjects_Wigwag_End = Common.listSimObjects.Count - 1
                             Common.iSimObjects_Beacon_Start = Common.listSimObjects.Count
-                            Common.listSimObjects.AddRange(fSimObjects)
+                            Common.listSimObjects.AddRange(beaconSimObjects)
                             Common.iSimObjects_Beacon_End = Common.listSimObjects.Count - 1
                             Common.iSimObjects_Omni_Start = Common.listSimObjects.Count
-                            Common.listSimObjects.AddRange(lSimObjects)
+                            Common.listSimObjects.AddRange(omniSimObjects)
                             Common.iSimObjects_Omni_End = Common.listSimObjects.Count - 1
                         Else
                             MsgBox("""" & xmlFilename & """ does not appear to be an AFLT SimObjects XML file.")
