@@ -244,7 +244,6 @@ Friend Module Utilities
 
 #Region "Create, configure and show screen and print objects (GroupBox, textbox, combobox, checkbox, updown box, button, )"
 
-    '++OK - Not used
     Friend Function ConfigureGroupBox(ByVal radiobuttons() As RadioButton, _
      ByVal nLines As Integer, _
      ByVal bUniform As Boolean, _
@@ -353,7 +352,6 @@ End Function
         Return New Size(nYMax - frm.Font.Height \ 2, y + frm.Font.Height + frm.Font.Height)
     End Function
 
-    '++OK - Not used
     Friend Sub ConfigureGroupBox(ByVal radiobuttons() As RadioButton, _
      ByVal nLines As Integer, _
      ByVal bUniform As Boolean, _
@@ -463,7 +461,6 @@ End Function
         If depth > lbl_gb.Height Then lbl_gb.Height = depth
         Return lbl_gb
     End Function
-    '++OK- Only used for coordinates
     Friend Function UniformButtonSize(ByVal buttons() As Button, _
                                    ByVal space As Integer, _
                                    ByRef frm As Form _
@@ -472,7 +469,7 @@ End Function
         Dim width As Integer = 0
         ' Height is fixed at two and a half font heights. Example: font height 16 gives 40.
         Dim height As Integer = frm.Font.Height + frm.Font.Height + frm.Font.Height \ 2
-        '++note - two frm.font.height added to height to account for a carriage return ahead of
+        ' Two frm.font.height added to height to account for a carriage return ahead of
         'the OK/Cancel buttons.  Also, allowance for multi-line buttons.
         Dim RH As Graphics = frm.CreateGraphics
         Try
@@ -493,14 +490,13 @@ End Function
         Return New Size(width, height)
     End Function
 
-    '++OK - Only used for coordinates
     Friend Function ShowButtons_H( _
                                  ByVal buttons() As Button, _
                                  ByVal x As Integer, _
                                  ByVal y As Integer, _
                                  ByVal space As Integer _
     ) As Integer
-        '++note - returns exit X coordinate
+        ' Returns exit X coordinate
 
         Dim btnItem As Button
         For Each btnItem In buttons
@@ -514,14 +510,13 @@ End Function
 
     End Function
 
-    '++OK - Only used for coordinates
     Friend Function ShowButtons_V( _
                                  ByVal buttons() As Button, _
                                  ByVal x As Integer, _
                                  ByVal y As Integer, _
                                  ByVal space As Integer _
     ) As Integer
-        '++note - returns exit Y coordinate
+        ' Returns exit Y coordinate
 
         Dim btnItem As Button
         For Each btnItem In buttons
@@ -533,7 +528,6 @@ End Function
 
     End Function
 
-    '++OK - Only used for coordinates
     Friend Function CheckBoxesExtent(ByVal checkboxes() As CheckBox, _
      ByVal nLines As Integer, _
      ByVal space_H As Integer, _
@@ -544,23 +538,23 @@ End Function
         If nLines < 0 Then nLines = checkboxes.Count
         ' nLines must not be zero, and the per-row count must not be zero, or Mod fails.
         Dim nCountPerLine As Integer = (checkboxes.Count + 1) \ nLines
-        Dim boxwidth As Integer = CType(0, Integer)
-        Dim CBSize As Size = CType(Nothing, Size)
+        Dim boxwidth As Integer = 0
+        Dim CBSize As Size
         Dim x_extent As Integer = 0
         Dim Ystart As Integer = 0
         Dim i As Integer
         Dim chkItem As CheckBox
         If bUniform Then
-            boxwidth = CType(0, Integer)
+            boxwidth = 0
             For Each chkItem In checkboxes
                 If chkItem.Width > boxwidth Then boxwidth = chkItem.Width
             Next
         End If
         For i = 0 To checkboxes.Count - 1
             If i > 0 And i Mod nCountPerLine = 0 Then
-                x_extent = CType(0, Integer)
+                x_extent = 0
                 ' A new row starts space_V below the height accumulated so far.
-                Ystart = CType(CBSize.Height + space_V, Integer)
+                Ystart = CBSize.Height + space_V
             End If
             If bUniform Then
                 x_extent += boxwidth
@@ -580,7 +574,6 @@ End Function
 
     End Function
 
-    '++OK - Only used for coordinates
     Friend Function ShowCheckBoxes( _
                                    ByVal checkboxes() As CheckBox, _
                                      ByVal xStart As Integer, _
@@ -590,18 +583,18 @@ End Function
                                      ByVal space_V As Integer, _
                                      ByVal bUniform As Boolean _
     ) As System.Drawing.Point
-        '++note - returns maximum Y and maximum X coordinates on last line
+        ' Returns maximum Y and maximum X coordinates on last line
 
         If nLines < 0 Then nLines = checkboxes.Count
         Dim nCountPerLine As Integer = (checkboxes.Count + 1) \ nLines
         Dim x As Integer = xStart
         Dim y As Integer = yStart
         Dim xMax As Integer = 0
-        Dim boxwidth As Integer = CType(0, Integer)
+        Dim boxwidth As Integer = 0
         Dim i As Integer
         Dim chkItem As CheckBox
         If bUniform Then
-            boxwidth = CType(0, Integer)
+            boxwidth = 0
             For Each chkItem In checkboxes
                 If chkItem.Width > boxwidth Then boxwidth = chkItem.Width
             Next
@@ -627,7 +620,6 @@ End Function
 
     End Function
 
-    '++OK - Only used for coordinates
     Friend Function ShowTextBox( _
                                ByVal tb As TextBox, _
                                ByVal lbl As Label, _
@@ -635,7 +627,7 @@ End Function
                                ByVal y As Integer, _
                                ByVal space_H As Integer _
     ) As System.Drawing.Point
-        '++note - returns maximum X, Y coordinates
+        ' Returns maximum X, Y coordinates
 
         tb.Location = New Point(x, y)
         ' The label is vertically centered on the text box, so a label shorter than the box moves
@@ -646,7 +638,6 @@ End Function
 
     End Function
 
-    '++OK - Only used for coordinates
     Friend Function ShowTextBox( _
                                ByVal tb As TextBox, _
                                ByVal lbl As Label, _
@@ -655,7 +646,7 @@ End Function
                                ByVal spaceH As Integer, _
                                ByVal spaceV As Integer _
     ) As System.Drawing.Point
-        '++note - returns maximum X, Y coordinates
+        ' Returns maximum X, Y coordinates
 
         tb.Location = New Point(x, y)
         ' A nonzero spaceV centers the label horizontally, below the box by spaceV or above it by
@@ -680,7 +671,6 @@ End Function
 
     End Function
 
-    '++OK - Only used for coordinates
     Friend Function ShowComboBox( _
                                  ByVal cb As ComboBox, _
                                  ByVal lbl As Label, _
@@ -689,7 +679,7 @@ End Function
                                  ByVal spaceH As Integer, _
                                  ByVal spaceV As Integer _
     ) As System.Drawing.Point
-        '++note - returns maximum X, Y coordinates
+        ' Returns maximum X, Y coordinates
 
         cb.Location = New Point(x, y)
         ' This uses the same placement rules as the six-argument ShowTextBox.
@@ -725,7 +715,7 @@ End Function
                                  ByVal spaceV As Integer, _
                                  ByVal fontheight As Integer
                                 ) As System.Drawing.Point
-        '++note - returns maximum X, Y coordinates
+        ' Returns maximum X, Y coordinates
         If gb.Text = "" Then y -= fontheight \ 2
         gb.Location = New Point(x, y)
         If lbl IsNot Nothing Then
@@ -753,7 +743,6 @@ End Function
 
     End Function
 
-    '++OK - Only used for coordinates
     Friend Function ShowUpDown( _
                                ByRef ud As NumericUpDown, _
                                ByRef lbl As Label, _
@@ -762,7 +751,7 @@ End Function
                                ByVal spaceH As Integer, _
                                ByVal spaceV As Integer _
      ) As System.Drawing.Point
-        '++note - returns maximum X, Y coordinates
+        ' Returns maximum X, Y coordinates
 
         ud.Location = New Point(x, y)
         ' This uses the same placement rules as the six-argument ShowTextBox.
@@ -785,7 +774,6 @@ End Function
 
     End Function
 
-    '++OK - Used only for sizing
     Friend Sub ResizeBtn(ByRef btn As Button, ByVal frm As Form)
 
         If Not btn Is Nothing AndAlso btn.Text <> "" Then
@@ -1129,7 +1117,7 @@ End Function
 
 #Region "Date and time functions"
 
-    '++Ok-  Validate string as time 
+    ' Validate string as time 
     Friend Function ValidateUserEnteredTime(ByVal sTime As String, ByVal fReformat As Boolean) As String
         Const sCharAllowed As String = "0123456789"
         Const sUnitAllowed As String = sCharAllowed & "ABCDEFGHIJKLMNOPQRSTUVWXYZ"
@@ -1190,7 +1178,7 @@ End Function
         Return sTime
     End Function
 
-    '++Ok-  Convert time string to numbers
+    ' Convert time string to numbers
     Friend Function TimeValue(ByVal sTime As String) As Integer
         Dim nPosn As Integer
         Dim nCount As Integer
@@ -1286,7 +1274,6 @@ End Function
 
 #Region "Form in view function"
 
-    '++ Not used
     Friend Function RectInView(ByVal rect As Rectangle) As Boolean
         'Check that at least 50% of screen is visible
         Dim i As Integer
@@ -1304,7 +1291,6 @@ End Function
 
 #Region "Process call to Converter DXTtoImage"
 
-    '++NotTestable - due to opensource download of DXTtoImage included
     Friend Function ConvertDXTtoImage(ByVal sPath_DXT As String, ByRef image As Bitmap, ByVal sPath_ImageTool As String) As Bitmap
         Dim p As New Process()
         Dim sResult As String = ""
@@ -1354,7 +1340,7 @@ End Function
 
 #Region "Return object as an object - not as a reference to the original object"
 
-    '++OK- Performs a deep copy on an object. Requires class to have "serializable" option set in class editor.
+    ' Performs a deep copy on an object. Requires class to have "serializable" option set in class editor.
     Friend Function DeepCopy(ByVal obj As Object) As Object
         Dim ms As New MemoryStream(1000)
         Dim f As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()

@@ -231,7 +231,7 @@ Partial Module Common
                                                     '             - Specular hotspot intensity.
                                                     '             - A gloss map (a map controlling glossiness or shininess, often arduous to define).
                                                     '             - Scales the strength of specular color within a diffuse texture.
-        Public Specular_Blooom_Floor As Single      '             - Not Used; Specifies the threshold below which the blooming effect is turned off
+        Public Specular_Bloom_Floor As Single      '             - Not Used; Specifies the threshold below which the blooming effect is turned off
         Public Scale_AmbientLight As Single         '             - Not Used; usually set to 1.0
 
         '                                            '           Only available under the Snow Flake dialog box

@@ -111,10 +111,8 @@ Partial Public Class MainPanel
         End If
     End Sub
     Private Sub GetElement(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cbElement.SelectedIndexChanged
-        Dim bytes() As Byte = {}
         Dim sString As String
-        Dim ListnI As New List(Of String)
-        Dim ListLID As New List(Of Library)
+        Dim listINI As New List(Of String)
         sColor_Front_File = ""            '  Empty the list that checks for valid colors.
         sColor_Back_File = ""
         sUseEffect = ""
@@ -128,8 +126,8 @@ Partial Public Class MainPanel
             sGuid_Attach = ""
         End If
         sName_Element = cbElement.Text
-        If Not (sName_Element = "" OrElse ReadTextFile_List(sPath_Lights_INI & "\" & sName_Element & ".ini", ListnI) <= 0) Then
-            For Each sString In ListnI
+        If Not (sName_Element = "" OrElse ReadTextFile_List(sPath_Lights_INI & "\" & sName_Element & ".ini", listINI) <= 0) Then
+            For Each sString In listINI
                 InitializeElement(sString)
             Next
         End If
@@ -147,7 +145,6 @@ Partial Public Class MainPanel
     End Sub
     Private Sub btnElement_Edit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnElement_Edit.Click
         Dim bError As Boolean
-        Dim listnI As New List(Of String)
         Dim iRC As Integer
         Dim sExt As String
         Dim i As Integer
@@ -334,7 +331,6 @@ Partial Public Class MainPanel
         End If
     End Sub
     Private Sub InitializeControls()
-        Dim nDefault As Integer
         Dim sngDefault As Single
         ' Set intial color and strobe setting for this light type.
         If bType_Wigwag Then        '  --------------- WIGWAG -----------------
@@ -435,10 +431,10 @@ Partial Public Class MainPanel
     Private Sub tbBeacon_On_Sec_TextChanged(sender As Object, e As EventArgs) Handles tbBeacon_On_Sec.LostFocus, tbBeacon_On_Sec.TextChanged
         ' Must be >0 and not more than the allowed on-time
         If tbBeacon_On_Sec.Text <> "" Then
-            Dim nOn_Mazz As Double = (60 / Math.Max(nBeacon_Period, 4)) * 3 / 4   '  The grace period is 3/4, so we only want 3/4.
+            Dim nOn_Max As Double = (60 / Math.Max(nBeacon_Period, 4)) * 3 / 4   '  The grace period is 3/4, so we only want 3/4.
             Single.TryParse(tbBeacon_On_Sec.Text, nBeacon_On_Sec)
-            If nBeacon_On_Sec > nOn_Mazz Or nBeacon_On_Sec <= 0 Then
-                MsgBox("Beacon on-time must be a positive number < " & nOn_Mazz.ToString("0.##"), MsgBoxStyle.SystemModal)
+            If nBeacon_On_Sec > nOn_Max Or nBeacon_On_Sec <= 0 Then
+                MsgBox("Beacon on-time must be a positive number < " & nOn_Max.ToString("0.##"), MsgBoxStyle.SystemModal)
                 If Not tbBeacon_On_Sec.Focused Then tbBeacon_On_Sec.Focus()
                 nBeacon_On_Sec = 0
             End If

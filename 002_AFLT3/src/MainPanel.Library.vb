@@ -326,8 +326,8 @@ Partial Public Class MainPanel
                 End If
             End If
 
-            Dim s_NU2Imp As String = Application.StartupPath & "\AFLT for P3D"
-            Files_General_IO.CreateFolder(s_NU2Imp, False)
+            Dim sPath_AddOn_P3D As String = Application.StartupPath & "\AFLT for P3D"
+            Files_General_IO.CreateFolder(sPath_AddOn_P3D, False)
 
             'Clear Scenery Folders----------------------------------------------------------
             bIgnore = False

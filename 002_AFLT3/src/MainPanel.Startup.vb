@@ -24,7 +24,6 @@ Partial Public Class MainPanel
         Dim Color As Common.Color
         Dim LType As Common.Light
         Dim obj As Object
-        Dim sSize As SizeF
         Dim sType As String
 
         '' Initial Vals

@@ -848,7 +848,7 @@ Module MakeLight_Att
             mtl.RGBA_Diffuse = "128/128/128/255"
             mtl.RGBA_Specular = "255/255/255/255"
             mtl.ZBias_Offset = 0
-            mtl.Specular_Blooom_Floor = 0.9F
+            mtl.Specular_Bloom_Floor = 0.9F
             mtl.SpecularPower = 50
             mtl.FinalAlphaMultiply = 1
 
@@ -877,7 +877,7 @@ Module MakeLight_Att
             Files_Binary.CopyBytes(BitConverter.GetBytes(mtl.Scale_Reflection), byMATE, iOffset, 4)
             Files_Binary.CopyBytes(BitConverter.GetBytes(mtl.PrecipitationOffset), byMATE, iOffset, 4)
             Files_Binary.CopyBytes(BitConverter.GetBytes(mtl.Scale_SpecularMapPower), byMATE, iOffset, 4)
-            Files_Binary.CopyBytes(BitConverter.GetBytes(mtl.Specular_Blooom_Floor), byMATE, iOffset, 4)
+            Files_Binary.CopyBytes(BitConverter.GetBytes(mtl.Specular_Bloom_Floor), byMATE, iOffset, 4)
             Files_Binary.CopyBytes(BitConverter.GetBytes(mtl.Scale_AmbientLight), byMATE, iOffset, 4)
 
             Files_Binary.CopyBytes(BitConverter.GetBytes(mtl.Source_Blend), byMATE, iOffset, 4)

@@ -393,16 +393,15 @@ Module MakeModel_X
     End Function
 
     Private Function AddAnimations_FSX() As Boolean
-        Dim nXANH_Start As Integer
         Dim nXANS_4 As Integer
         Dim nDOOR_OPEN As Integer
         Dim nStart As Integer
         Dim sA() As String
-        Dim sSurface As String = "", sAuto As String
+        Dim sSurface As String = ""
         Dim nXAPC As Integer, nXANK As Integer
         Dim nXANI As Integer
         Dim s As String
-        Dim i As Integer, j As Integer
+        Dim i As Integer
         Dim nXANL As Integer
         Dim nXANE As Integer
 
@@ -515,7 +514,6 @@ Module MakeModel_X
 
         'new 3/27/2014
         Dim nVISL_Last As Integer
-        Dim nIterations As Integer, nVISL_Children As Integer
 
         Dim listA As New List(Of String)
         Dim nLast As Integer, nVISL_Current As Integer, sVISL As String, i As Integer, n As Integer

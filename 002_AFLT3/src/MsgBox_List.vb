@@ -221,7 +221,7 @@ Public Class MsgBox_List
     Private Sub ConfigureDialog(ByVal bDialogResized As Boolean)
         Dim nHeight As Integer = Me.FontHeight
         Dim nBorder As Integer = nHeight + nHeight
-        Dim nTary As Integer 'height of target region for test
+        Dim nHeight_Below As Integer 'height needed below the list
         'Figure out the sizing elemnts
         Dim nWidth As Integer
 
@@ -255,40 +255,40 @@ Public Class MsgBox_List
                 nWidth = nBorder + lbList.Width + nBorder
             End Using
         End If
-        Dim nTary1 As Integer = nHeight
+        Dim nTop As Integer = nHeight
         If lblTitle.Text <> "" Then
-            lblTitle.Location = New Point((ClientSize.Width - lblTitle.Width) \ 2, nTary1)
-            nTary1 += (lblTitle.Height + nHeight)
+            lblTitle.Location = New Point((ClientSize.Width - lblTitle.Width) \ 2, nTop)
+            nTop += (lblTitle.Height + nHeight)
         End If
 
-        lbList.Location = New Point(nBorder, nTary1)
+        lbList.Location = New Point(nBorder, nTop)
 
         ' This reserves space below the list for one gap, the question label and the button row,
         ' each followed by a font-height gap.
-        nTary = nHeight  'the bottom border; enough room for the buttons
-        If lblQuestion.Text <> "" Then nTary += (lblQuestion.Height + nHeight)
-        If btn1.Text <> "" Then nTary += (btn1.Height + nHeight)
+        nHeight_Below = nHeight  'the bottom border; enough room for the buttons
+        If lblQuestion.Text <> "" Then nHeight_Below += (lblQuestion.Height + nHeight)
+        If btn1.Text <> "" Then nHeight_Below += (btn1.Height + nHeight)
         If bDialogResized Then
             ' After a user resize the list fills the remaining height but never drops below 10 px.
-            lbList.Height = Math.Max(ClientSize.Height - lbList.Location.Y - nTary, 10)    'min
+            lbList.Height = Math.Max(ClientSize.Height - lbList.Location.Y - nHeight_Below, 10)    'min
         Else
             ' Height allows at least five rows plus 40 px and is capped at half the working-area
             ' height. For example, ItemHeight 13 with 3 items gives 13*5+40 = 105.
             lbList.Height = Math.Min(Screen.GetWorkingArea(Me).Height \ 2, lbList.ItemHeight * Math.Max(5, lbList.Items.Count) + 5 + 35)    'max
             'Minimum Size will be < width of list box. But fit the biggest line in list or fit title
-            Me.ClientSize = New Size(lbList.Width + nBorder + nBorder, lbList.Location.Y + lbList.Height + nTary)
+            Me.ClientSize = New Size(lbList.Width + nBorder + nBorder, lbList.Location.Y + lbList.Height + nHeight_Below)
         End If
         '
-        nTary1 = lbList.Location.Y + lbList.Height + nHeight
+        nTop = lbList.Location.Y + lbList.Height + nHeight
         If lblQuestion.Text <> "" Then
-            lblQuestion.Location = New Point(nBorder + (lbList.Width - lblQuestion.Width) \ 2, nTary1)
-            nTary1 += (lblQuestion.Height + nHeight)
+            lblQuestion.Location = New Point(nBorder + (lbList.Width - lblQuestion.Width) \ 2, nTop)
+            nTop += (lblQuestion.Height + nHeight)
         End If
 
-        If btn1.Visible Then btn1.Location = New Point(nBorder, nTary1)
-        If btn2.Visible Then btn2.Location = New Point(btn1.Location.X + btn1.Width + Me.FontHeight, nTary1)
-        If btn3.Visible Then btn3.Location = New Point(btn2.Location.X + btn2.Width + Me.FontHeight, nTary1)
-        btnPrint_Save.Location = New Point(Me.ClientSize.Width - nBorder - btnPrint_Save.Width, nTary1)
+        If btn1.Visible Then btn1.Location = New Point(nBorder, nTop)
+        If btn2.Visible Then btn2.Location = New Point(btn1.Location.X + btn1.Width + Me.FontHeight, nTop)
+        If btn3.Visible Then btn3.Location = New Point(btn2.Location.X + btn2.Width + Me.FontHeight, nTop)
+        btnPrint_Save.Location = New Point(Me.ClientSize.Width - nBorder - btnPrint_Save.Width, nTop)
 
     End Sub
 
