@@ -146,7 +146,7 @@ Module FSVersion
 
         ' fFSVer here is the loop variable and hides the module field of the same name, so the
         ' running-version result is left untouched.
-        For fFSVer As Int32 = 0 To 11
+        For fFSVer As Int32 = 0 To FSVER_TOP
             ' A base folder restored from settings is kept only while the executable is still
             ' inside it. Otherwise it is looked up again in the registry, where GetRegItem also
             ' checks for the executable and returns "" when it is absent.
@@ -331,7 +331,7 @@ Module FSVersion
         End While
 
         ' The choice is kept in the table only for slots 0 to 11.
-        If (GetCompilerPath_User <> "") And (fFSVer >= 0 And fFSVer <= 11) Then
+        If (GetCompilerPath_User <> "") And (fFSVer >= 0 And fFSVer <= FSVER_TOP) Then
             sPath_BGLComp(fFSVer) = GetCompilerPath_User
         End If
 
@@ -340,7 +340,7 @@ Module FSVersion
     ''' Returns "" for out-of-range versions.
     ''' </summary>
     Friend Function CurrentCompilerPath(ByVal fFSVer As Int32) As String
-        If (fFSVer >= 0 And fFSVer <= 11) Then
+        If (fFSVer >= 0 And fFSVer <= FSVER_TOP) Then
             Return sPath_BGLComp(fFSVer)
         Else
             Return ""
@@ -454,7 +454,7 @@ Module FSVersion
         Dim fSetting As Boolean = False
         GetCfgFilePath = ""
 
-        If (fFSver >= 0 And fFSver <= 11) Then
+        If (fFSver >= 0 And fFSver <= FSVER_TOP) Then
             fUsers = (fFSver = FSVER_SE)
             ' Tries the user data folders in turn, or only sSearchFolder when one is given.
             Do

@@ -431,7 +431,7 @@ Partial Public Class MainPanel
     Private Sub tbBeacon_On_Sec_TextChanged(sender As Object, e As EventArgs) Handles tbBeacon_On_Sec.LostFocus, tbBeacon_On_Sec.TextChanged
         ' Must be >0 and not more than the allowed on-time
         If tbBeacon_On_Sec.Text <> "" Then
-            Dim nOn_Max As Double = (60 / Math.Max(nBeacon_Period, 4)) * 3 / 4   '  The grace period is 3/4, so we only want 3/4.
+            Dim nOn_Max As Double = (60 / Math.Max(nBeacon_Period, BEACON_PERIOD_MIN)) * 3 / 4   '  The grace period is 3/4, so we only want 3/4.
             Single.TryParse(tbBeacon_On_Sec.Text, nBeacon_On_Sec)
             If nBeacon_On_Sec > nOn_Max Or nBeacon_On_Sec <= 0 Then
                 MsgBox("Beacon on-time must be a positive number < " & nOn_Max.ToString("0.##"), MsgBoxStyle.SystemModal)

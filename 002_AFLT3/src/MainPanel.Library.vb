@@ -333,7 +333,7 @@ Partial Public Class MainPanel
             bIgnore = False
             ' The twelve scenery slots are indexed like sPathFS. They are cleared here and
             ' refilled by tbSceneryFolderName_LostFocus at the end of the load.
-            For nIndex = 0 To 11
+            For nIndex = 0 To FSVER_TOP
                 bSaveArray(nIndex) = False
                 sPath_Scenery_Save(nIndex) = ""
             Next
@@ -455,7 +455,7 @@ Partial Public Class MainPanel
     Private Sub tbSceneryFolderName_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles tbPath_SceneryFolder.TextChanged
         sPath_SceneryFolder = tbPath_SceneryFolder.Text
         Dim sFolder As String
-        For nIndex As Integer = 0 To 11
+        For nIndex As Integer = 0 To FSVER_TOP
             If (sPathFS(nIndex) <> "") And (sPath_SceneryFolder <> "") Then
                 sFolder = tbPath_SceneryFolder.Text
                 If Path.IsPathRooted(sPath_SceneryFolder) = False Then

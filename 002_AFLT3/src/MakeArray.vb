@@ -85,7 +85,7 @@ Public Class MakeArray
     EnableControls()
     ' Indexes 0 to 11 are the same version slots that btnGo walks. A version is preselected only
     ' if it was saved before and has a scenery path.
-    For iChk As Integer = 0 To 11
+    For iChk As Integer = 0 To FSVER_TOP
       If bSaveArray(iChk) And sPath_Scenery_Save(iChk) <> "" Then
         FSControls_Select(listChks, iChk, True)
       End If
@@ -272,7 +272,7 @@ Public Class MakeArray
        WriteTextFile_List(sCompiledName & ".xml", listDef, 0) Then
 
       'Compile and copy the array to the appropriate Scenery Folders  _
-      For nFSver = 11 To 0 Step -1
+      For nFSver = FSVER_TOP To 0 Step -1
         ' Versions run from 11 down to 0, and the first failure stops the loop. That leaves nFSver
         ' >= 0, so the success message is not shown.
         If FSControls_IsChecked(listChks, nFSver) AndAlso _

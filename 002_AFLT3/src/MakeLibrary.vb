@@ -85,7 +85,7 @@ Public Class MakeLibrary
         bP3d = False
 
         ' Any configured simulator path from 4 to 11 makes the airport XML controls visible.
-        For sim As Integer = 4 To 11
+        For sim As Integer = 4 To FSVER_TOP
             If sPathFS(sim) <> "" Then
                 bP3d = True
                 Exit For
