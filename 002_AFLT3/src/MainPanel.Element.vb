@@ -331,7 +331,6 @@ Partial Public Class MainPanel
         End If
     End Sub
     Private Sub InitializeControls()
-        Dim sngDefault As Single
         ' Set intial color and strobe setting for this light type.
         If bType_Wigwag Then        '  --------------- WIGWAG -----------------
             cbColor_Front.Text = "Amber"
@@ -340,24 +339,23 @@ Partial Public Class MainPanel
             cbColor_Front.Text = "Strobe"
             sColor_Front = "strobe"
             If chkStrobe_LimitVis.Checked Then
-                If tbSpread_H.Text = "" Then tbSpread_H.Text = CStr(180)
-                If tbSpread_V.Text = "" Then tbSpread_V.Text = CStr(90)
+                If tbSpread_H.Text = "" Then tbSpread_H.Text = CStr(DEFAULT_SPREAD_H)
+                If tbSpread_V.Text = "" Then tbSpread_V.Text = CStr(DEFAULT_SPREAD_V)
             End If
         ElseIf bType_PAPI Or bType_VASI Then '  -------------- PAPI / VASI --------------
             ' Set the slope default if it is zero.
             If tbSlope.Text = "" Then
-                sngDefault = 3
-                tbSlope.Text = sngDefault.ToString("0.0")
+                tbSlope.Text = DEFAULT_TILT.ToString("0.0")
                 tbOrientation_LostFocus(tbSlope, Nothing)
             End If
         ElseIf bType_Beacon Then       '  Beacon, Beacon
             cbColor_Front.Text = "Beacon"
             sColor_Front = "Beacon"
             If tbBeacon_Period.Text = "" Then
-                tbBeacon_Period.Text = CStr(2)
+                tbBeacon_Period.Text = CStr(DEFAULT_BEACON_PERIOD)
             End If
             If tbBeacon_On_Sec.Text = "" Then
-                tbBeacon_On_Sec.Text = CStr(1)
+                tbBeacon_On_Sec.Text = CStr(DEFAULT_BEACON_ON)
             End If
         End If
         '  Determine which controls should be enabled.

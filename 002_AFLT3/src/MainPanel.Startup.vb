@@ -10,7 +10,6 @@ Partial Public Class MainPanel
 
         Dim ColorList As New List(Of String)
         Dim TypeList As New List(Of String)
-        Dim XLIList As New List(Of String)
 
         Dim bContinue As Boolean
         Dim bListColor As Boolean

@@ -104,11 +104,6 @@ Partial Public Class MainPanel
     ''' and any Tick handler has to be attached with AddHandler.
     ''' </summary>
     Private tmrStartUp As New Windows.Forms.Timer
-    ''' <summary>
-    ''' Size is a structure, so this field holds its own copy. Later changes to the form's size do
-    ''' not show up here until it is assigned again.
-    ''' </summary>
-    Private MeSize As Size
 
     Private sPCL_Trigger_Prev As String
 
