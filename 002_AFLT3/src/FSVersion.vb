@@ -728,12 +728,9 @@ Module FSVersion
             ' SetupPath and AppPath are treated as alternatives, and both names are tried.
             If sItem.Equals("SetupPath", StringComparison.OrdinalIgnoreCase) Or _
                sItem.Equals("AppPath", StringComparison.OrdinalIgnoreCase) Then
-                Dim as0() As String = {"SetupPath", "AppPath"}
-                ReDim asKey(as0.Length - 1)
-                asKey = as0
+                asKey = {"SetupPath", "AppPath"}
             Else
-                Dim as0() As String = {sItem}
-                asKey = as0
+                asKey = {sItem}
             End If
 
             Dim sKeyBuff As String

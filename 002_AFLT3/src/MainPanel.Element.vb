@@ -282,7 +282,7 @@ Partial Public Class MainPanel
     End Sub
     Private Sub chkAllInOne_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) _
     Handles chkAttToScenery.CheckedChanged
-        bAttToscenery = chkAttToScenery.Checked
+        bAttToScenery = chkAttToScenery.Checked
         EnableControls()
     End Sub
     Private Sub btnNew_Guid_click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnNewGuid.Click

@@ -18,7 +18,7 @@ Partial Public Class MainPanel
         AddLightChars(model)
 
         model.LightOnly = bLightOnly
-        model.AttToScenery = bAttToscenery
+        model.AttToScenery = bAttToScenery
 
         ' An empty front color leaves the model's own value instead of clearing it.
         If sColor_Front <> "" Then model.Color_Front = sColor_Front

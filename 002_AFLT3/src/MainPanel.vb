@@ -77,7 +77,7 @@ Partial Public Class MainPanel
 
     Private bDX9 As Boolean
     Private bKillShadow As Boolean
-    Private bAttToscenery As Boolean
+    Private bAttToScenery As Boolean
 
     Private bType_Omni As Boolean
     Private bType_Split As Boolean
