@@ -122,6 +122,8 @@ Public Module ProgramFolder
         Dim info As New ProcessStartInfo("mono", """" & Path.Combine(sFolder, "AFLT3.Tests.exe") & """ " & tClass.FullName & " " & sMethod) With {
             .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True, .WorkingDirectory = sFolder}
         info.EnvironmentVariables("MONO_IOMAP") = "all"
+        ' A home of its own: Mono's file registry and the file dialog's remembered folder start empty.
+        info.EnvironmentVariables("HOME") = sFolder
         info.EnvironmentVariables("AFLT_STUBS") = StubsFolder()
         Dim p As Process
         Dim sOut As String
